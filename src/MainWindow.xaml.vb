@@ -1079,8 +1079,8 @@ Partial Public Class MainWindow
 
     Private Sub PrevTrick_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles PrevTrick.Click
 
-        If TrickState.PrevCard4 IsNot Nothing Then
-            MessageBox.Show(TrickState.PrevCard1 + TrickState.PrevCard2 + TrickState.PrevCard3 + TrickState.PrevCard4)
+        If TrickHistory.PrevCard4 IsNot Nothing Then
+            MessageBox.Show(TrickHistory.PrevCard1 + TrickHistory.PrevCard2 + TrickHistory.PrevCard3 + TrickHistory.PrevCard4)
         Else : MessageBox.Show("There is no previous Trick for this game.")
         End If
 

@@ -39,6 +39,7 @@ Partial Module AllPlayers
         End If
     End Function
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function FindCard(hand As HandCards, Value As CardValue, Type As CardType) As PlayingCard
         If (From card In hand.Cards Order By card.CardValue Where card.CardValue = CType(Value, CardValue) Where card.CardType = CType(Type, CardType)).FirstOrDefault IsNot Nothing Then
             Return (From card In hand.Cards Order By card.CardValue Where card.CardValue = CType(Value, CardValue) Where card.CardType = CType(Type, CardType)).FirstOrDefault

@@ -16,14 +16,14 @@ Partial Module AllPlayers
             ' highest. Trump-suit cards are excluded, so this finds nothing when trump is led.
             Dim CardSchmear = hand.Cards.OrderBy(Function(card) card.CardValue).
                                          Where(Function(card) card.CardValue > 9).
-                                         Where(Function(card) card.Suit.ID = suit AndAlso Not card.Suit.ID = TrumpCardID).
+                                         Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                          FirstOrDefault
             If Not CardSchmear Is Nothing Then
                 ' Repeats the query above. Both must keep the same filters, or the null check no
                 ' longer guards this result.
                 Return hand.Cards.OrderBy(Function(card) card.CardValue).
                                   Where(Function(card) card.CardValue > 9).
-                                  Where(Function(card) card.Suit.ID = suit AndAlso Not card.Suit.ID = TrumpCardID).
+                                  Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                   FirstOrDefault
             End If
         End If
@@ -32,12 +32,12 @@ Partial Module AllPlayers
             ' Reached only when the led suit holds no non-trump card above 9.
             Dim CardSchmear = hand.Cards.OrderBy(Function(card) card.CardValue).
                                          Where(Function(card) card.CardValue = CardValue.King).
-                                         Where(Function(card) card.Suit.ID = suit AndAlso Not card.Suit.ID = TrumpCardID).
+                                         Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                          FirstOrDefault
             If Not CardSchmear Is Nothing Then
                 Return hand.Cards.OrderBy(Function(card) card.CardValue).
                                   Where(Function(card) card.CardValue = CardValue.King).
-                                  Where(Function(card) card.Suit.ID = suit AndAlso Not card.Suit.ID = TrumpCardID).
+                                  Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                   FirstOrDefault
             End If
         End If
@@ -46,12 +46,12 @@ Partial Module AllPlayers
             ' Ascending order again, so this gives the cheapest led-suit card above 3.
             Dim CardSchmear = hand.Cards.OrderBy(Function(card) card.CardValue).
                                          Where(Function(card) card.CardValue > 3).
-                                         Where(Function(card) card.Suit.ID = suit AndAlso Not card.Suit.ID = TrumpCardID).
+                                         Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                          FirstOrDefault
             If Not CardSchmear Is Nothing Then
                 Return hand.Cards.OrderBy(Function(card) card.CardValue).
                                   Where(Function(card) card.CardValue > 3).
-                                  Where(Function(card) card.Suit.ID = suit AndAlso Not card.Suit.ID = TrumpCardID).
+                                  Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                   FirstOrDefault
 
             End If
@@ -60,13 +60,13 @@ Partial Module AllPlayers
         If (Not TrumpCardID = 4) And (suit = TrumpCardID) Then 'Wenn der TrumpCard nicht das blatt ist,
             Dim CardSchmear = hand.Cards.OrderByDescending(Function(card) card.CardValue).
                                          Where(Function(card) card.CardValue > 0).
-                                         Where(Function(card) card.Suit.ID = suit AndAlso Not card.Suit.ID = TrumpCardID).
+                                         Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                          FirstOrDefault
             If Not CardSchmear Is Nothing Then
 
                 Return hand.Cards.OrderByDescending(Function(card) card.CardValue).
                                   Where(Function(card) card.CardValue > 0).
-                                  Where(Function(card) card.Suit.ID = suit AndAlso Not card.Suit.ID = TrumpCardID).
+                                  Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                   FirstOrDefault
 
 
@@ -92,13 +92,13 @@ Partial Module AllPlayers
         If (Not TrumpCardID = 4) And (suit = TrumpCardID) Then 'Wenn Spieler Trumpf anspielt
             Dim CardSchmear = hand.Cards.OrderByDescending(Function(card) card.CardValue).
                                          Where(Function(card) card.CardValue > 3).
-                                         Where(Function(card) card.Suit.ID = suit AndAlso Not card.Suit.ID = TrumpCardID).
+                                         Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                          FirstOrDefault
             If Not CardSchmear Is Nothing Then
 
                 Return hand.Cards.OrderByDescending(Function(card) card.CardValue).
                                   Where(Function(card) card.CardValue > 3).
-                                  Where(Function(card) card.Suit.ID = suit AndAlso Not card.Suit.ID = TrumpCardID).
+                                  Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                   FirstOrDefault 'blatt
 
 
@@ -110,7 +110,7 @@ Partial Module AllPlayers
         ' 2.
         If TrumpCardID = 4 Then 'Wenn TrumpCard blatt ist,
             Return (From card In hand.Cards Order By card.CardRatedValue Descending
-                    Where card.Suit.ID = suit).Where(Function(card) card.CardValue > 2).
+                    Where card.CardType = suit).Where(Function(card) card.CardValue > 2).
                                                FirstOrDefault
 
         End If

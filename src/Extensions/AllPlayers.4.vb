@@ -10,25 +10,25 @@ Partial Module AllPlayers
 
         If TrumpCardID <> 4 And suit <> TrumpCardID Then
             'Schmieren
-            If hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardSuit = suit).Where(Function(card) card.CardRatedValue >= 0).Where(Function(card) card.CardValue <> CardValue.Under).Where(Function(card) card.CardValue <> CardValue.Over).FirstOrDefault IsNot Nothing Then
+            If hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardType = suit).Where(Function(card) card.CardRatedValue >= 0).Where(Function(card) card.CardValue <> CardValue.Under).Where(Function(card) card.CardValue <> CardValue.Over).FirstOrDefault IsNot Nothing Then
                 ' Highest CardRatedValue wins; OrderByDescending is stable, so ties go to the
                 ' earlier card in the hand.
-                Return hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardSuit = suit).Where(Function(card) card.CardRatedValue >= 0).Where(Function(card) card.CardValue <> CardValue.Under).Where(Function(card) card.CardValue <> CardValue.Over).FirstOrDefault
+                Return hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardType = suit).Where(Function(card) card.CardRatedValue >= 0).Where(Function(card) card.CardValue <> CardValue.Under).Where(Function(card) card.CardValue <> CardValue.Over).FirstOrDefault
             End If
         End If
 
         If TrumpCardID <> 4 And suit = TrumpCardID Then
             'Schmieren
-            If hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardSuit = TrumpCardID).Where(Function(card) card.CardValue <> CardValue.Under).Where(Function(card) card.CardValue <> CardValue.Over).Where(Function(card) card.CardRatedValue >= 0).FirstOrDefault IsNot Nothing Then
-                Return hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardSuit = TrumpCardID).Where(Function(card) card.CardValue <> CardValue.Under).Where(Function(card) card.CardValue <> CardValue.Over).Where(Function(card) card.CardRatedValue >= 0).FirstOrDefault
+            If hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardType = TrumpCardID).Where(Function(card) card.CardValue <> CardValue.Under).Where(Function(card) card.CardValue <> CardValue.Over).Where(Function(card) card.CardRatedValue >= 0).FirstOrDefault IsNot Nothing Then
+                Return hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardType = TrumpCardID).Where(Function(card) card.CardValue <> CardValue.Under).Where(Function(card) card.CardValue <> CardValue.Over).Where(Function(card) card.CardRatedValue >= 0).FirstOrDefault
             End If
         End If
 
         ' Reached only when no eligible trump-suit card remains besides Unders, so an Under is
         ' given before any Over.
         If TrumpCardID <> 4 And suit = TrumpCardID Then
-            If hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardSuit = TrumpCardID).Where(Function(card) card.CardValue <> CardValue.Over).Where(Function(card) card.CardRatedValue >= 0).FirstOrDefault IsNot Nothing Then
-                Return hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardSuit = TrumpCardID).Where(Function(card) card.CardValue <> CardValue.Over).Where(Function(card) card.CardRatedValue >= 0).FirstOrDefault
+            If hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardType = TrumpCardID).Where(Function(card) card.CardValue <> CardValue.Over).Where(Function(card) card.CardRatedValue >= 0).FirstOrDefault IsNot Nothing Then
+                Return hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardType = TrumpCardID).Where(Function(card) card.CardValue <> CardValue.Over).Where(Function(card) card.CardRatedValue >= 0).FirstOrDefault
             End If
         End If
 
@@ -36,14 +36,14 @@ Partial Module AllPlayers
         ' come back here.
         If TrumpCardID <> 4 And suit = TrumpCardID Then
             'kleinsten Trumpf
-            If hand.Cards.OrderBy(Function(card) card.CardValue).Where(Function(card) card.CardSuit = TrumpCardID).FirstOrDefault IsNot Nothing Then
-                Return hand.Cards.OrderBy(Function(card) card.CardValue).Where(Function(card) card.CardSuit = TrumpCardID).FirstOrDefault
+            If hand.Cards.OrderBy(Function(card) card.CardValue).Where(Function(card) card.CardType = TrumpCardID).FirstOrDefault IsNot Nothing Then
+                Return hand.Cards.OrderBy(Function(card) card.CardValue).Where(Function(card) card.CardType = TrumpCardID).FirstOrDefault
             End If
         End If
 
         If TrumpCardID = 4 Then
             ' Unders and Overs are not excluded in this case.
-            Return hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardSuit = suit).Where(Function(card) card.CardRatedValue >= 0).FirstOrDefault
+            Return hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardType = suit).Where(Function(card) card.CardRatedValue >= 0).FirstOrDefault
         End If
 
     End Function

@@ -13,7 +13,7 @@ Partial Module AllPlayers
         If TrumpCardID <> 4 Then
             'Lowest Trump Card
             Dim LowestCard As PlayingCard = hand.Cards.OrderBy(Function(card) card.CardRatedValue).
-            Where(Function(card) card.CardSuit = suit).
+            Where(Function(card) card.CardType = suit).
             Where(Function(card) card.CardValue <> "2").
             Where(Function(card) card.CardValue <> "3").
             Where(Function(card) card.CardRatedValue >= 0).
@@ -23,7 +23,7 @@ Partial Module AllPlayers
                 ' Cards valued "2" or "3" and negative ratings are never chosen; from ratings 5
                 ' and 1 of the suit, the 1 is returned.
                 Return hand.Cards.OrderBy(Function(card) card.CardRatedValue).
-            Where(Function(card) card.CardSuit = suit).
+            Where(Function(card) card.CardType = suit).
             Where(Function(card) card.CardValue <> "2").
             Where(Function(card) card.CardValue <> "3").
             Where(Function(card) card.CardRatedValue >= 0).
@@ -31,7 +31,7 @@ Partial Module AllPlayers
             Else
                 'Trumpfunter
                 Return hand.Cards.OrderBy(Function(card) card.CardRatedValue).
-            Where(Function(card) card.CardSuit = suit).
+            Where(Function(card) card.CardType = suit).
             Where(Function(card) card.CardValue <> "2").
             Where(Function(card) card.CardValue <> "3").
             Where(Function(card) card.CardRatedValue >= 0).

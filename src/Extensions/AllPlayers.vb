@@ -97,6 +97,7 @@ Namespace Extensions
         ''' <summary>
         ''' True only if one card matches both the value and the suit.
         ''' </summary>
+        <System.Runtime.CompilerServices.Extension()>
         Public Function HasCard(ByVal hand As HandCards, ByVal kind As CardValue, ByVal suit As CardType) As Boolean
             Return hand.Cards.Any(Function(c) c.CardValue = kind AndAlso c.CardType = suit)
         End Function

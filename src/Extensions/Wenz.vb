@@ -16,7 +16,7 @@ Module Wenz
         Dim freiZwischenspieler As Integer
 
         ' Outside the Wenz contract the player always supports the trick.
-        If TrumpCardID <> CardType.Wenz Then Return True
+        If TrumpCardID <> 4 Then Return True
 
         Dim _LeadSuitCard As New PlayingCard With {.CardType = LeadSuitID}
 
@@ -35,7 +35,7 @@ Module Wenz
             End If
             If Wnd.TrickState.PlayerIdCard1 <> DeclarerID Then
                 If Wnd.TrickState.Card1.Contains("A") Then Return True
-                If TrumpCardID <> CardType.Wenz Then Return False
+                If TrumpCardID <> 4 Then Return False
             End If
         End If
 

@@ -246,7 +246,16 @@ Namespace Models
             Next
             Return Cards
         End Function
+        Private _CardTypeID As Integer
+
+        ''' <summary>
+        ''' The suit that GetCardTypeInfo was last asked about.
+        ''' </summary>
+        Public Function GetCardType() As Integer
+            Return _CardTypeID
+        End Function
         Public Sub GetCardTypeInfo(hand As HandCards, LeadSuitID As Integer)
+            _CardTypeID = LeadSuitID
             ' GetHandPlayableCards never returns Nothing. HandHasCardType is set True when the
             ' lead suit is held and otherwise keeps its prior value.
             If GetHandPlayableCards(hand, LeadSuitID) IsNot Nothing Then
