@@ -47,8 +47,7 @@ Friend Class Table
 
     ''' <summary>
     ''' Runs body on the one STA thread that all tests share, as WPF objects need, and passes its
-    ''' failure on. One thread for the whole run, because WPF and WinForms on several threads one
-    ''' after another crash the runtime under Wine.
+    ''' failure on.
     ''' </summary>
     Public Shared Sub Sta(body As Action)
         Dim failure As ExceptionDispatchInfo = Nothing
