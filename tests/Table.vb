@@ -31,7 +31,7 @@ Friend Class Table
     End Sub
 
     ''' <summary>
-    ''' Runs test on a new STA thread with a fresh window and passes its failure on.
+    ''' Runs test on the shared STA thread with a fresh window and passes its failure on.
     ''' </summary>
     Public Shared Sub Play(test As Action(Of Table))
         Sta(Sub()

@@ -18,19 +18,11 @@ Public Class CardSorter
 
     Property SortBy As CardSortType
 
+    ''' <summary>
+    ''' The descending order with the two cards swapped.
+    ''' </summary>
     Function Compare(ByVal x As PlayingCard, ByVal y As PlayingCard) As Integer Implements IComparer(Of PlayingCard).Compare
-        Select Case Me.SortBy
-            Case CardSortType.KindOnly
-                Return x.CardRatedValue.CompareTo(y.CardRatedValue)
-            Case CardSortType.SuitOnly
-                Return x.CardType.CompareTo(y.CardType)
-            Case CardSortType.SuitThenKind
-                If x.CardType <> y.CardType Then Return x.CardType.CompareTo(y.CardType)
-                Return x.CardRatedValue.CompareTo(y.CardRatedValue)
-            Case Else
-                If x.CardRatedValue <> y.CardRatedValue Then Return x.CardRatedValue.CompareTo(y.CardRatedValue)
-                Return x.CardType.CompareTo(y.CardType)
-        End Select
+        Return New CardSorterDescending(Me.SortBy).Compare(y, x)
     End Function
 End Class
 End Namespace
