@@ -304,6 +304,7 @@ Partial Public Class MainWindow
         If iTricks > 7 Or iTricks = 0 Then
             CenterPanel.Children.Clear()
             Hand4.Reset()
+            totalMove = 1
             NewGame()
         Else
             MessageBox.Show("You cannot break a running game!")
@@ -321,7 +322,7 @@ Partial Public Class MainWindow
             ' AutoPlaceCardOnTable.
             If sender.CardOwner = 2 Then
 
-                If processing Then
+                If processing Or GameOver Then
                     Exit Sub
                 End If
                 processing = True
@@ -1079,7 +1080,7 @@ Partial Public Class MainWindow
 
     Private Sub PrevTrick_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles PrevTrick.Click
 
-        If TrickHistory.PrevCard4 IsNot Nothing Then
+        If TrickHistory?.PrevCard4 IsNot Nothing Then
             MessageBox.Show(TrickHistory.PrevCard1 + TrickHistory.PrevCard2 + TrickHistory.PrevCard3 + TrickHistory.PrevCard4)
         Else : MessageBox.Show("There is no previous Trick for this game.")
         End If

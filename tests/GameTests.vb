@@ -83,6 +83,21 @@ Public Class GameTests
     End Sub
 
     <Fact>
+    Public Sub NewGameDuringTheFirstTrick_TheNextGamePlaysWholeTricks()
+        Table.Play(Sub(t)
+                       t.Click("button")
+                       t.FixDeal()
+                       t.Contract(3, 3)
+                       ' North and East have played; the new game's dealer, East, leads alone.
+                       t.Click("button")
+                       t.FixDeal()
+                       t.Contract(3, 3)
+                       Assert.Empty(t.Click(t.Wnd.Hand2.Cards.Last()))
+                       Assert.Equal(4, t.Wnd.TrickHistory.Cards.Count)
+                   End Sub)
+    End Sub
+
+    <Fact>
     Public Sub WholeGame_EndsAfterEightTricksWithAllPointsCounted_AndANewGameIsDealt()
         Table.Play(Sub(t)
                        t.Click("button")
@@ -100,12 +115,25 @@ Public Class GameTests
                        ' The declarer's side wins with 61 points or more.
                        Assert.Contains(If(declarer > 60, "Won Games: 100 %", "Won Games: 0 %"), result)
                        Assert.All(t.Hands, Sub(h) Assert.Equal(8, h.Cards.Count))
+
+                       ' Until Play is pressed, South's cards of the new deal stay in hand.
+                       Dim card = t.Wnd.Hand2.Cards(0)
+                       t.Click(card)
+                       Assert.Contains(card, t.Wnd.Hand2.Cards)
+                       Assert.Empty(t.Wnd.Hand4.Cards)
+                       ' Then the new game plays whole tricks from its dealer on.
+                       t.FixDeal()
+                       t.Contract(3, 3)
+                       Assert.Empty(t.Click(t.Wnd.Hand2.Cards.Last()))
+                       Assert.Equal(4, t.Wnd.TrickHistory.Cards.Count)
                    End Sub)
     End Sub
 
     <Fact>
     Public Sub PreviousTrick_SaysThereIsNoneBeforeTheFirstTrick_ThenShowsThatTricksCards()
         Table.Play(Sub(t)
+                       ' Before any game there is no trick to show, and the program goes on.
+                       Assert.Equal({"There is no previous Trick for this game."}, t.Click("PrevTrick"))
                        ' The dealer moves on with each New Game: North, East, then South, who leads.
                        For game = 1 To 3
                            t.Click("button")
