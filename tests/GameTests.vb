@@ -90,11 +90,19 @@ Public Class GameTests
                        t.Contract(3, 3)
                        ' North and East have played; the new game's dealer, East, leads alone.
                        t.Click("button")
-                       t.FixDeal()
-                       t.Contract(3, 3)
-                       Assert.Empty(t.Click(t.Wnd.Hand2.Cards.Last()))
-                       Assert.Equal(4, t.Wnd.TrickHistory.Cards.Count)
+                       FirstTrickIsWhole(t)
                    End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Declares an Acorn Solo for West on a fixed deal, presses Play and has South play a card:
+    ''' the trick that the dealer leads must then be whole.
+    ''' </summary>
+    Private Shared Sub FirstTrickIsWhole(t As Table)
+        t.FixDeal()
+        t.Contract(3, 3)
+        Assert.Empty(t.Click(t.Wnd.Hand2.Cards.Last()))
+        Assert.Equal(4, t.Wnd.TrickHistory.Cards.Count)
     End Sub
 
     <Fact>
@@ -122,10 +130,7 @@ Public Class GameTests
                        Assert.Contains(card, t.Wnd.Hand2.Cards)
                        Assert.Empty(t.Wnd.Hand4.Cards)
                        ' Then the new game plays whole tricks from its dealer on.
-                       t.FixDeal()
-                       t.Contract(3, 3)
-                       Assert.Empty(t.Click(t.Wnd.Hand2.Cards.Last()))
-                       Assert.Equal(4, t.Wnd.TrickHistory.Cards.Count)
+                       FirstTrickIsWhole(t)
                    End Sub)
     End Sub
 
