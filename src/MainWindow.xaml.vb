@@ -113,7 +113,7 @@ Partial Public Class MainWindow
     Sub NewGame()
         Dim PlayersArr As HandCards() = {Hand0, Hand1, Hand2, Hand3}
 
-        ' Blocks South's card clicks until updateContract clears the flag after Play is pressed.
+        ' Blocks South's card clicks until PlayCard_Click clears the flag when South is to move.
         processing = True
 
 
@@ -545,6 +545,7 @@ Partial Public Class MainWindow
         Catch ex As Exception
             MessageBox.Show($"{Environment.NewLine}{ex.ToString}")
             Debug.Print($"{Environment.NewLine}{ex.ToString}")
+            processing = False
 
         End Try
     End Sub
@@ -697,12 +698,13 @@ Partial Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' Commits the chosen contract, which also clears processing, then lets the computer seats play
-    ''' from the dealer onward until South is to move.
+    ''' Commits the chosen contract, then lets the computer seats play from the dealer onward until
+    ''' South is to move, and only then clears processing.
     ''' </summary>
     Private Sub PlayCard_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles PlayCard.Click
 
         updateContract(False)
+        PlayCard.IsEnabled = False
 
         GameStatus = GameState.FirstCardInTrick
 
@@ -718,12 +720,14 @@ Partial Public Class MainWindow
                 Exit Sub
             End If
             If nextMove = 2 Then
+                processing = False
                 If nextMove = 2 Then Exit Sub
             End If
             If nextMove = i Then AutoCardsCB.SelectCard(PlayersArrCB(nextMove), nextMove, sk.declarer, GameStatus, testCB(nextMove), sk.trumpCard, Nothing, Me, sk.leadSuit)
             If nextMove = i AndAlso i > 0 Then GameStatus = GameState.AnotherCardInTrick
 
         Next
+        processing = False
         System.Threading.Thread.Sleep(200)
         System.Windows.Forms.Application.DoEvents()
 
@@ -837,8 +841,6 @@ Partial Public Class MainWindow
         For j = 0 To Panel3.Children.Count - 1
             Panel3.Children.Item(j).Opacity = 0.021
         Next
-
-        processing = False
 
     End Sub
 

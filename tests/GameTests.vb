@@ -50,11 +50,16 @@ Public Class GameTests
         Table.Play(Sub(t)
                        t.Click("button")
                        t.FixDeal()
+                       ' A South click that arrives while the computer seats play is not taken.
+                       Dim early = t.Wnd.Hand2.Cards(0)
+                       t.Wnd.Dispatcher.BeginInvoke(Sub() t.Click(early))
                        ' The first game's dealer is North; West declares an Acorn Solo.
                        Assert.Empty(t.Contract(3, 3))
                        Assert.Equal({CardOwner.North, CardOwner.East}, t.Wnd.Hand4.Cards.Select(Function(c) c.CardOwner))
                        Assert.Equal({7, 7, 8, 8}, t.Hands.Select(Function(h) h.Cards.Count))
                        Assert.EndsWith("South", CStr(t.Find(Of Label)("label1").Content))
+                       ' Play can't be pressed again while the game runs.
+                       Assert.False(t.Find(Of Button)("PlayCard").IsEnabled)
                    End Sub)
     End Sub
 
