@@ -145,10 +145,7 @@ Public Class GameTests
                        ' Before any game there is no trick to show, and the program goes on.
                        Assert.Equal({"There is no previous Trick for this game."}, t.Click("PrevTrick"))
                        ' The dealer moves on with each New Game: North, East, then South, who leads.
-                       For game = 1 To 3
-                           t.Click("button")
-                       Next
-                       t.FixDeal()
+                       t.DealBy(CardOwner.South)
                        t.Contract(2, 0)
                        Assert.Equal({"There is no previous Trick for this game."}, t.Click("PrevTrick"))
 

@@ -128,6 +128,17 @@ Friend Class Table
     End Sub
 
     ''' <summary>
+    ''' In a fresh window, presses New Game until dealer deals (North deals the first game), then
+    ''' fixes the deal.
+    ''' </summary>
+    Public Sub DealBy(dealer As CardOwner)
+        For game = 0 To dealer
+            Click("button")
+        Next
+        FixDeal()
+    End Sub
+
+    ''' <summary>
     ''' Picks declarer and game type in the lists and presses Play.
     ''' </summary>
     Public Function Contract(declarer As Integer, gameType As Integer) As List(Of String)

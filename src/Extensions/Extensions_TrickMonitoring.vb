@@ -227,7 +227,7 @@ Module Extensions_TrickMonitoring
 
                         If .Item(L).CardValue = CardValue.Ten Then
                             If .Item(L).IsAlreadyPlayed Then
-                                If Not .Item(L).IsAlreadyPlayed Then
+                                If TrickHistoryHasCard(th, CardValue.Ace, CardType.Acorn) Then
                                     .Item(L).IsHighestCardInColor = True
                                     FoundCard = .Item(L)
                                     Return "K Ⴖ"
@@ -236,11 +236,11 @@ Module Extensions_TrickMonitoring
                         End If
 
                         ' A played Ace loses its highest-in-colour flag. The "10" label is then
-                        ' returned unless FoundCard is marked as played.
+                        ' returned unless the Ten is in the history too.
                         If .Item(L).CardValue = CardValue.Ace Then
                             If .Item(L).IsAlreadyPlayed Then
                                 .Item(L).IsHighestCardInColor = False
-                                If Not FoundCard.IsAlreadyPlayed Then
+                                If Not TrickHistoryHasCard(th, CardValue.Ten, CardType.Acorn) Then
                                     FoundCard.IsHighestCardInColor = True
                                     Return "10 Ⴖ"
                                 End If
@@ -295,7 +295,7 @@ Module Extensions_TrickMonitoring
 
                         If .Item(L).CardValue = CardValue.Ten Then
                             If .Item(L).IsAlreadyPlayed Then
-                                If Not .Item(L).IsAlreadyPlayed Then
+                                If TrickHistoryHasCard(th, CardValue.Ace, CardType.Spade) Then
                                     .Item(L).IsHighestCardInColor = True
                                     FoundCard = .Item(L)
                                     Return "K ♠"
@@ -308,7 +308,7 @@ Module Extensions_TrickMonitoring
 
                                 .Item(L).IsHighestCardInColor = False
 
-                                If Not FoundCard.IsAlreadyPlayed Then
+                                If Not TrickHistoryHasCard(th, CardValue.Ten, CardType.Spade) Then
                                     FoundCard.IsHighestCardInColor = True
                                     Return "10 ♠"
                                 End If
@@ -361,7 +361,7 @@ Module Extensions_TrickMonitoring
 
                         If .Item(L).CardValue = CardValue.Ten Then
                             If .Item(L).IsAlreadyPlayed Then
-                                If Not .Item(L).IsAlreadyPlayed Then
+                                If TrickHistoryHasCard(th, CardValue.Ace, CardType.Ring) Then
                                     .Item(L).IsHighestCardInColor = True
                                     FoundCard = .Item(L)
                                     Return "K Ꚛ"
@@ -374,7 +374,7 @@ Module Extensions_TrickMonitoring
 
                                 .Item(L).IsHighestCardInColor = False
 
-                                If Not FoundCard.IsAlreadyPlayed Then
+                                If Not TrickHistoryHasCard(th, CardValue.Ten, CardType.Ring) Then
                                     FoundCard.IsHighestCardInColor = True
                                     Return "10 Ꚛ"
                                 End If

@@ -257,10 +257,12 @@ Namespace Models
         Public Sub GetCardTypeInfo(hand As HandCards, LeadSuitID As Integer)
             _CardTypeID = LeadSuitID
             ' GetHandPlayableCards never returns Nothing. HandHasCardType is set True when the
-            ' lead suit is held and otherwise keeps its prior value.
+            ' lead suit is held and False when it is not.
             If GetHandPlayableCards(hand, LeadSuitID) IsNot Nothing Then
                 If GetHandPlayableCards(hand, LeadSuitID).Count > 0 Then
                     HandHasCardType = True
+                Else
+                    HandHasCardType = False
                 End If
             Else
                 HandHasCardType = False
@@ -326,12 +328,13 @@ Namespace Models
             Next
         End Sub
         ''' <summary>
-        ''' Applies only in Solo or Wenz: true when the declarer played the first card of the trick.
-        ''' In other modes the flag keeps its prior value.
+        ''' Applies only in Solo or Wenz: for the declarer true when three cards lie, so that he plays
+        ''' last; for an opponent true when the declarer played the first card of the trick. In
+        ''' other modes the flag keeps its prior value.
         ''' </summary>
         Public Sub NoEnemyComingAfter(Wnd As MainWindow)
             If HandIsInTeamDeclarer And Wnd.GameModus = GameMode.Solo Or HandIsInTeamDeclarer And Wnd.GameModus = GameMode.Wenz Then
-                If Wnd.TrickState.PlayerIdCard1 = Wnd.sk.declarer Then
+                If Wnd.TrickState.CountCardsInTrick = 3 Then
                     NoEnemyComingLater = True
                 Else
                     NoEnemyComingLater = False

@@ -56,12 +56,13 @@ Public Class TrickContent
 
 
     Private Sub CardCollectionChanged(ByVal sender As Object, ByVal e As NotifyCollectionChangedEventArgs)
+        _countValue = Cards.Count
         Me.OnPropertyChanged("Count")
     End Sub
 
 
     ''' <summary>
-    ''' CountPlayedTrumpCards, GetWinnerCard, CurrentTrickWinner and Count keep their values.
+    ''' CountPlayedTrumpCards, GetWinnerCard and CurrentTrickWinner keep their values.
     ''' </summary>
     Public Sub Reset()
         Cards.Clear()
@@ -110,7 +111,7 @@ Public Class TrickContent
 
 
     ''' <summary>
-    ''' Set only in AddCard, while CountCardsInTrick always reflects Cards.
+    ''' Updated before each Count notification, so like CountCardsInTrick it reflects Cards.
     ''' </summary>
     Public ReadOnly Property Count As Integer
         Get
