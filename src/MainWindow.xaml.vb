@@ -158,7 +158,7 @@ Partial Public Class MainWindow
         nextMove = sk.iGeber
         updateTurnToMoveMessage(sk.iGeber)
         sk.leadPlayer = sk.iGeber
-        GameStatus = 2
+        GameStatus = GameState.SpielAus
 
         cbxDeclarer.SelectedIndex = 4
         ' Index 8 is the entry that SelectionChanged ignores, so Play stays disabled until a real
@@ -219,6 +219,7 @@ Partial Public Class MainWindow
         Hand3.SortByDescending(CardSorter.CardSortType.KindOnly)
 
         ' when pkayer clicks on specifc card
+        CircDeck.RemoveHandler(Primitives.ToggleButton.CheckedEvent, New RoutedEventHandler(AddressOf OnCardSelected))
         CircDeck.AddHandler(Primitives.ToggleButton.CheckedEvent, New RoutedEventHandler(AddressOf OnCardSelected))
 
         Dim j As Integer
@@ -423,13 +424,13 @@ Partial Public Class MainWindow
                 System.Windows.Forms.Application.DoEvents()
                 Sleep(250)
 
-                TrickHistory.PrevCard4 = "Unknown"
+                If TrickHistory.PrevCard4 Is Nothing Then TrickHistory.PrevCard4 = "Unknown"
                 ' These copies run before the fourth card's text is stored in TrickState.Card4
-                ' below.
+                ' below, so the fourth card's own text is copied.
                 If totalMove Mod 4 = 0 Then TrickHistory.PrevCard1 = TrickState.Card1
                 If totalMove Mod 4 = 0 Then TrickHistory.PrevCard2 = TrickState.Card2
                 If totalMove Mod 4 = 0 Then TrickHistory.PrevCard3 = TrickState.Card3
-                If totalMove Mod 4 = 0 Then If TrickState.Card4 IsNot Nothing Then TrickHistory.PrevCard4 = TrickState.Card4
+                If totalMove Mod 4 = 0 Then TrickHistory.PrevCard4 = StrCardValue.ToString & " " & StrCardTypeSymbol
 
                 If totalMove Mod 4 = 1 Then TrickState.Card1 = StrCardValue.ToString & " " & StrCardTypeSymbol
                 If totalMove Mod 4 = 1 Then
@@ -622,7 +623,7 @@ Partial Public Class MainWindow
         ' A game has eight tricks. After the eighth, the result is counted and a new game is dealt
         ' straight away.
         If iTricks > 7 Then
-            GameStatus = 2
+            GameStatus = GameState.SpielAus
 
             iPlayedGames += 1
             ' The declaring side needs more than 60 points and the opponents need 60. At 61 to 59
@@ -961,12 +962,12 @@ Partial Public Class MainWindow
         HistoryTextBox.AppendText(Environment.NewLine + StrOwner + ": " + StrCardTypeSymbol + " " + StrCardValue)
         HistoryTextBox.ScrollToEnd()
 
-        TrickHistory.PrevCard4 = "Unknown"
+        If TrickHistory.PrevCard4 Is Nothing Then TrickHistory.PrevCard4 = "Unknown"
 
         If totalMove Mod 4 = 0 Then TrickHistory.PrevCard1 = TrickState.Card1
         If totalMove Mod 4 = 0 Then TrickHistory.PrevCard2 = TrickState.Card2
         If totalMove Mod 4 = 0 Then TrickHistory.PrevCard3 = TrickState.Card3
-        If totalMove Mod 4 = 0 Then If TrickState.Card4 IsNot Nothing Then TrickHistory.PrevCard4 = TrickState.Card4
+        If totalMove Mod 4 = 0 Then TrickHistory.PrevCard4 = StrCardValue.ToString & " " & StrCardTypeSymbol
 
         If totalMove Mod 4 = 1 Then TrickState.Card1 = StrCardValue.ToString & " " & StrCardTypeSymbol
         If totalMove Mod 4 = 1 Then
@@ -978,6 +979,7 @@ Partial Public Class MainWindow
             TrickState.PlayerIdCard2 = -1
             TrickState.PlayerIdCard3 = -1
             TrickState.PlayerIdCard3 = -1
+            SetCardsProps(CurrentCard)
         End If
 
         If totalMove Mod 4 = 2 Then TrickState.Card2 = StrCardValue.ToString & " " & StrCardTypeSymbol

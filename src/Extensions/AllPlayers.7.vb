@@ -29,9 +29,9 @@ Namespace Extensions
                     highestTrumpCard = hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardValue = "3").LastOrDefault()
                 End If
             Else
-                ' The sort is ascending here, so LastOrDefault returns the highest-rated matching
-                ' card.
-                highestTrumpCard = hand.Cards.OrderBy(Function(card) card.CardRatedValue).Where(Function(card) card.CardType = 4 AndAlso hand.TrumpID = TrumpCardID).Where(Function(card) card.CardValue <> "2").Where(Function(card) card.CardValue <> "3").Where(Function(card) card.CardRatedValue >= 0).LastOrDefault()
+                ' The sort is descending as above, so LastOrDefault returns the lowest-rated
+                ' matching card.
+                highestTrumpCard = hand.Cards.OrderByDescending(Function(card) card.CardRatedValue).Where(Function(card) card.CardType = 4 AndAlso hand.TrumpID = TrumpCardID).Where(Function(card) card.CardValue <> "2").Where(Function(card) card.CardValue <> "3").Where(Function(card) card.CardRatedValue >= 0).LastOrDefault()
             End If
 
             ' This is Nothing when no filter matched any card.

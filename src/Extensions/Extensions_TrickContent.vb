@@ -38,6 +38,7 @@ Namespace Extensions
                                     myCard = tempCard
                                     Return myCard
                                 End If
+                                tempCard = Nothing
                             End If
                         Else
                             itm = MaxCount.Item(j)

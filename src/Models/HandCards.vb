@@ -103,7 +103,7 @@ Namespace Models
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
-            RemoveHandler Cards.CollectionChanged, AddressOf CardCollectionChanged
+            MyBase.Dispose()
         End Sub
         ''' <summary>
         ''' One card per line, each followed by a newline. An empty hand gives an empty string.

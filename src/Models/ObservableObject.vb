@@ -14,7 +14,7 @@ Namespace Models
         Public Sub SetValue(Of TValue)(ByRef field As TValue, newValue As TValue, <CallerMemberName> Optional propertyName As String = "")
             If field IsNot Nothing Then
 
-                If Not EqualityComparer(Of TValue).Default.Equals(field, Nothing) And field.Equals(newValue) Then
+                If field.Equals(newValue) Then
                     Return
                 End If
             End If
