@@ -555,6 +555,7 @@ Partial Public Class MainWindow
 
         cbxDeclarer.SelectedIndex = 4
         cbxContractSuit.SelectedIndex = 8
+        PlayCard.IsEnabled = False
         sFirstCardCurrentTrick = String.Empty
         sk.declarerScore = 0
         sk.defenderScore = 0

@@ -15,6 +15,8 @@ Public Class GameTests
         Table.Play(Sub(t)
                        Assert.Equal(5, t.Find(Of ComboBox)("cbxDeclarer").Items.Count)
                        Assert.Equal(9, t.Find(Of ComboBox)("cbxContractSuit").Items.Count)
+                       ' No game type is chosen and no card dealt yet, so Play waits.
+                       Assert.False(t.Find(Of Button)("PlayCard").IsEnabled)
                        Dim circle = t.Find(Of Panel)("CircDeck").Children.Cast(Of PlayingCard)().ToList()
                        Assert.Equal(32, circle.Select(Function(c) (c.CardType, c.CardValue)).Distinct().Count())
 
