@@ -416,7 +416,7 @@ Partial Public Class MainWindow
 
                 sender.IsAlreadyPlayed = True
                 If sender.CardOwner = 2 Then Hand2.RemoveCard(sender)
-                Hand4.AddCard(DirectCast(sender, UIElement))
+                Hand4.AddCard(sender)
 
                 ' DoEvents pumps queued clicks while this handler is still running, so the
                 ' processing flag set above is what keeps a second South click from entering
@@ -430,9 +430,9 @@ Partial Public Class MainWindow
                 If totalMove Mod 4 = 0 Then TrickHistory.PrevCard1 = TrickState.Card1
                 If totalMove Mod 4 = 0 Then TrickHistory.PrevCard2 = TrickState.Card2
                 If totalMove Mod 4 = 0 Then TrickHistory.PrevCard3 = TrickState.Card3
-                If totalMove Mod 4 = 0 Then TrickHistory.PrevCard4 = StrCardValue.ToString & " " & StrCardTypeSymbol
+                If totalMove Mod 4 = 0 Then TrickHistory.PrevCard4 = StrCardValue & " " & StrCardTypeSymbol
 
-                If totalMove Mod 4 = 1 Then TrickState.Card1 = StrCardValue.ToString & " " & StrCardTypeSymbol
+                If totalMove Mod 4 = 1 Then TrickState.Card1 = StrCardValue & " " & StrCardTypeSymbol
                 If totalMove Mod 4 = 1 Then
                     TrickState.Card2 = Nothing
                     TrickState.Card3 = Nothing
@@ -445,9 +445,9 @@ Partial Public Class MainWindow
                     SetCardsProps(sender)
                 End If
 
-                If totalMove Mod 4 = 2 Then TrickState.Card2 = StrCardValue.ToString & " " & StrCardTypeSymbol
-                If totalMove Mod 4 = 3 Then TrickState.Card3 = StrCardValue.ToString & " " & StrCardTypeSymbol
-                If totalMove Mod 4 = 0 Then TrickState.Card4 = StrCardValue.ToString & " " & StrCardTypeSymbol
+                If totalMove Mod 4 = 2 Then TrickState.Card2 = StrCardValue & " " & StrCardTypeSymbol
+                If totalMove Mod 4 = 3 Then TrickState.Card3 = StrCardValue & " " & StrCardTypeSymbol
+                If totalMove Mod 4 = 0 Then TrickState.Card4 = StrCardValue & " " & StrCardTypeSymbol
 
                 If totalMove Mod 4 = 1 Then TrickState.PlayerIdCard1 = nextMove
                 If totalMove Mod 4 = 2 Then TrickState.PlayerIdCard2 = nextMove
@@ -968,9 +968,9 @@ Partial Public Class MainWindow
         If totalMove Mod 4 = 0 Then TrickHistory.PrevCard1 = TrickState.Card1
         If totalMove Mod 4 = 0 Then TrickHistory.PrevCard2 = TrickState.Card2
         If totalMove Mod 4 = 0 Then TrickHistory.PrevCard3 = TrickState.Card3
-        If totalMove Mod 4 = 0 Then TrickHistory.PrevCard4 = StrCardValue.ToString & " " & StrCardTypeSymbol
+        If totalMove Mod 4 = 0 Then TrickHistory.PrevCard4 = StrCardValue & " " & StrCardTypeSymbol
 
-        If totalMove Mod 4 = 1 Then TrickState.Card1 = StrCardValue.ToString & " " & StrCardTypeSymbol
+        If totalMove Mod 4 = 1 Then TrickState.Card1 = StrCardValue & " " & StrCardTypeSymbol
         If totalMove Mod 4 = 1 Then
 
 
@@ -983,9 +983,9 @@ Partial Public Class MainWindow
             SetCardsProps(CurrentCard)
         End If
 
-        If totalMove Mod 4 = 2 Then TrickState.Card2 = StrCardValue.ToString & " " & StrCardTypeSymbol
-        If totalMove Mod 4 = 3 Then TrickState.Card3 = StrCardValue.ToString & " " & StrCardTypeSymbol
-        If totalMove Mod 4 = 0 Then TrickState.Card4 = StrCardValue.ToString & " " & StrCardTypeSymbol
+        If totalMove Mod 4 = 2 Then TrickState.Card2 = StrCardValue & " " & StrCardTypeSymbol
+        If totalMove Mod 4 = 3 Then TrickState.Card3 = StrCardValue & " " & StrCardTypeSymbol
+        If totalMove Mod 4 = 0 Then TrickState.Card4 = StrCardValue & " " & StrCardTypeSymbol
 
         If totalMove Mod 4 = 1 Then TrickState.PlayerIdCard1 = nextMove
         If totalMove Mod 4 = 2 Then TrickState.PlayerIdCard2 = nextMove

@@ -15,15 +15,13 @@ Partial Module AllPlayers
         If LastOfSuit.FirstOrDefault IsNot Nothing Then
             ' With such a trump in hand, lead the highest lead-suit card above 3 that is not a
             ' Ten. This gives Nothing when no lead-suit card qualifies.
-            Dim HighestCard = (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = LeadSuitID Where card.CardValue <> CardValue.Ten Where card.CardValue > 3).FirstOrDefault
-            Return HighestCard
+            Return (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = LeadSuitID Where card.CardValue <> CardValue.Ten Where card.CardValue > 3).FirstOrDefault
         Else
             Dim HighestCard = (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = LeadSuitID Where card.CardValue > 3).FirstOrDefault
             If HighestCard IsNot Nothing Then
                 ' Any lead-suit card above 3, even a Ten, switches the pick to the highest
                 ' non-trump card above 3, whatever its suit.
-                Dim LowestNoTrump = (From card In hc.Cards Order By card.CardValue Descending Where card.CardType <> TrumpID Where card.CardValue > 3).FirstOrDefault
-                Return LowestNoTrump
+                Return (From card In hc.Cards Order By card.CardValue Descending Where card.CardType <> TrumpID Where card.CardValue > 3).FirstOrDefault
             Else
                 If (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = LeadSuitID).FirstOrDefault IsNot Nothing Then
                     Return (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = LeadSuitID).FirstOrDefault
@@ -41,8 +39,8 @@ Partial Module AllPlayers
 
     <System.Runtime.CompilerServices.Extension()>
     Public Function FindCard(hand As HandCards, Value As CardValue, Type As CardType) As PlayingCard
-        If (From card In hand.Cards Order By card.CardValue Where card.CardValue = CType(Value, CardValue) Where card.CardType = CType(Type, CardType)).FirstOrDefault IsNot Nothing Then
-            Return (From card In hand.Cards Order By card.CardValue Where card.CardValue = CType(Value, CardValue) Where card.CardType = CType(Type, CardType)).FirstOrDefault
+        If (From card In hand.Cards Order By card.CardValue Where card.CardValue = Value Where card.CardType = Type).FirstOrDefault IsNot Nothing Then
+            Return (From card In hand.Cards Order By card.CardValue Where card.CardValue = Value Where card.CardType = Type).FirstOrDefault
         Else
             Return Nothing
         End If

@@ -10,7 +10,6 @@ Namespace Extensions
 
         Public Function SelectFirstCardCommonCheck_ALL(hc As HandCards, Wnd As MainWindow, CardsPanel As Object, TrumpID As Integer, LeadSuitID As Integer) As PlayingCard
 
-            Dim ReturnCard As PlayingCard
             Dim handString As String
             Dim FoundCard As PlayingCard
             Dim AutoCardPlayFirst As New AutoCardPlay(Wnd.sk.trumpCard, Wnd)
@@ -86,8 +85,7 @@ Namespace Extensions
             playingCards = Nothing
             ' Returns Nothing when no card was chosen; CaseFindCardIsNothing picks the fallback in
             ' that case.
-            If FoundCard IsNot Nothing Then ReturnCard = FoundCard
-            SelectFirstCardCommonCheck_ALL = ReturnCard
+            Return FoundCard
         End Function
 
         Public Function NonTrumpCards(ByVal hand As HandCards, ByVal TrumpID As Integer) As String

@@ -14,8 +14,7 @@ Namespace Extensions
         <Extension()>
         Public Function WenzCardHigherPosWinCard(tc As Models.TrickContent, hc As Models.HandCards, Wnd As MainWindow, CardsPanel As Object, TrumpID As Integer, LeadSuitID As Integer) As Models.PlayingCard
             Dim j
-            Dim myCard As Models.PlayingCard    'Stores the card the ai player will play
-            Dim tempCard As Models.PlayingCard = Nothing
+            Dim tempCard As Models.PlayingCard = Nothing    'Stores the card the ai player will play
             ' The Unter test is a substring check on this text, so any winner text containing "U"
             ' takes the Unter branch.
             Dim sWinCard As String = Wnd.TrickState.GetWinnerCard.ToString
@@ -31,23 +30,18 @@ Namespace Extensions
                         If sWinCard.Contains("U") Then 'U = Unter
                             itm = MaxCount.Item(j)
                             If itm.CardShortName.Contains("U") AndAlso LeadSuitID = TrumpID Then
-                                itm = MaxCount.Item(j)
                                 tempCard = CType(itm, Models.PlayingCard)
                                 If tc.IsCardLower(tc.GetWinnerCard, tempCard) Then
                                     ' maximal card is next higher card
-                                    myCard = tempCard
-                                    Return myCard
+                                    Return tempCard
                                 End If
                                 tempCard = Nothing
                             End If
                         Else
                             itm = MaxCount.Item(j)
                             If itm.CardType = LeadSuitID Then
-                                itm = MaxCount.Item(j)
                                 If itm.CardShortName.Contains("U") = False And AllPlayers.GetHighestCard(hc, LeadSuitID, TrumpID) IsNot Nothing Then
-                                    itm = MaxCount.Item(j)
                                     If (itm.ToString = AllPlayers.GetHighestCard(hc, LeadSuitID, TrumpID).ToString) Then
-                                        itm = MaxCount.Item(j)
                                         tempCard = CType(itm, Models.PlayingCard)
                                     End If
                                 End If
@@ -57,13 +51,11 @@ Namespace Extensions
                 End If
 
                 MaxCount = Nothing
-
-                ' If no card is found, myCard stays Nothing, so callers must handle a Nothing
-                ' result.
-                If tempCard IsNot Nothing Then myCard = tempCard
             End If
 
-            Return myCard
+            ' If no card is found, tempCard stays Nothing, so callers must handle a Nothing
+            ' result.
+            Return tempCard
         End Function
 
         ''' <summary>
@@ -116,7 +108,6 @@ Namespace Extensions
 
             Dim sWinnerCard As String
             Dim line As String
-            Dim tempstr As String
 
             sWinnerCard = hand.GetHandExTrumpString(TrumpCardID)
 
@@ -128,8 +119,7 @@ Namespace Extensions
                     line = theLine
                     ' Both vbLf and vbCr are removed so that no separator character left over from
                     ' the split stays on the line.
-                    tempstr = Replace(line, vbLf, "")
-                    line = Replace(tempstr, vbCr, "")
+                    line = Replace(Replace(line, vbLf, ""), vbCr, "")
                     If line IsNot Nothing Then
                         If line.Contains("10") Then
                             Return line
@@ -141,8 +131,7 @@ Namespace Extensions
 
                 For Each theLine In lines
                     line = theLine
-                    tempstr = Replace(line, vbLf, "")
-                    line = Replace(tempstr, vbCr, "")
+                    line = Replace(Replace(line, vbLf, ""), vbCr, "")
                     If line IsNot Nothing Then
                         If line.Contains("A") Then
                             Return line
@@ -154,8 +143,7 @@ Namespace Extensions
 
                 For Each theLine In lines
                     line = theLine
-                    tempstr = Replace(line, vbLf, "")
-                    line = Replace(tempstr, vbCr, "")
+                    line = Replace(Replace(line, vbLf, ""), vbCr, "")
                     If line IsNot Nothing Then
                         If line.Contains("K") Then
                             Return line
@@ -167,8 +155,7 @@ Namespace Extensions
 
                 For Each theLine In lines
                     line = theLine
-                    tempstr = Replace(line, vbLf, "")
-                    line = Replace(tempstr, vbCr, "")
+                    line = Replace(Replace(line, vbLf, ""), vbCr, "")
                     If line IsNot Nothing Then
                         ' 9, 8 and 7 are tested on each line in turn, so the first line holding
                         ' any of them wins, not the lowest rank.
@@ -197,7 +184,6 @@ Namespace Extensions
         Public Function GetCurrentTrickWinnerCard(tc As Models.TrickContent, MyForm As MainWindow) As String
             ' Uses the same scan as GetCurrentTrickWinner but returns the card text. It returns
             ' Nothing when an exception is caught or the index falls outside 0 to 3.
-            Dim myWinnerCard As String
             Try
                 Dim iBest As Integer
                 If MyForm.TrickState.CountCardsInTrick > 1 Then
@@ -217,12 +203,11 @@ Namespace Extensions
 
                 If iBest = 3 Then Return MyForm.TrickState.Card4
 
-                myWinnerCard = Nothing
             Catch ex As Exception
                 MessageBox.Show(Environment.NewLine & DateAndTime.Now.ToString & "; " & ex.ToString)
                 Debug.Print(Environment.NewLine & DateAndTime.Now.ToString & "; " & ex.ToString)
             End Try
-            Return myWinnerCard
+            Return Nothing
         End Function
 
 

@@ -12,7 +12,6 @@ Namespace Extensions
         ''' </summary>
         Public Function SelectFirstCardCallAceCheck_TO(hc As Models.HandCards, Wnd As MainWindow, CardsPanel As Object, TrumpID As Integer, LeadSuitID As Integer) As Models.PlayingCard
             ' TO 1 Layer 10, 11 and 14
-            Dim myCard As Models.PlayingCard
             Dim selectedCard As Models.PlayingCard
 
             If SearchCalledAce(hc, Wnd) IsNot Nothing Then
@@ -35,9 +34,7 @@ Namespace Extensions
                 End If
             End If
 
-            If selectedCard IsNot Nothing Then myCard = selectedCard
-
-            Return myCard
+            Return selectedCard
 
         End Function
 
@@ -51,8 +48,6 @@ Namespace Extensions
         Public Function SelectNextCardTrumpCheck_TO(hc As Models.HandCards, Wnd As MainWindow, CardsPanel As Object, TrumpID As Integer, LeadSuitID As Integer) As Models.PlayingCard
             ' Layer 2
             Dim j
-            Dim myCard As Models.PlayingCard
-
             Dim tempCard As Models.PlayingCard
             Dim TrickState As Models.TrickContent = Wnd.TrickState
             Dim itm As Object
@@ -101,12 +96,10 @@ Namespace Extensions
                             ' one.
                             itm = MaxCount.Item(j)
                             If itm.CardType = TrumpID Then
-                                itm = MaxCount.Item(j)
                                 tempCard = CType(itm, Models.PlayingCard)
                                 If tempCard IsNot Nothing Then
                                     If tempCard.CardValue > 3 Then
-                                        myCard = tempCard
-                                        Return myCard
+                                        Return tempCard
                                     End If
                                 End If
                             End If
@@ -117,11 +110,7 @@ Namespace Extensions
 
             MaxCount = Nothing
 
-            If tempCard IsNot Nothing Then
-                myCard = tempCard
-            End If
-
-            Return myCard
+            Return tempCard
         End Function
 
         ''' <summary>
@@ -168,8 +157,7 @@ Namespace Extensions
 
         ''' <summary>
         ''' Uses the same search order and guards as SearchCalledAce, but calls GetHandString at
-        ''' each check. CurrentCard is passed ByVal, so assigning it leaves the caller's variable
-        ''' unchanged; only the return value carries the card.
+        ''' each check. CurrentCard is not read.
         ''' </summary>
         Public Function PlayNonAceCards(hand As Models.HandCards, MyForm As MainWindow, CurrentCard As Models.PlayingCard) As Models.PlayingCard
 
@@ -177,13 +165,11 @@ Namespace Extensions
                 If hand.GetHandString IsNot Nothing Then
                     If AllPlayers.FindCardByKind(hand, MyForm.RufAs.CardType, 7, 10).CardType = MyForm.RufAs.CardType Then
                         If MyForm.sRufAs IsNot Nothing Then
-                            If hand.GetHandString.ToString.Contains(MyForm.sRufAs) = False Then
-                                CurrentCard = AllPlayers.FindCardByKind(hand, MyForm.RufAs.CardType, 7, 10)
-                                Return CurrentCard
+                            If hand.GetHandString.Contains(MyForm.sRufAs) = False Then
+                                Return AllPlayers.FindCardByKind(hand, MyForm.RufAs.CardType, 7, 10)
                             End If
                         Else
-                            CurrentCard = AllPlayers.FindCardByKind(hand, MyForm.RufAs.CardType, 7, 10)
-                            Return CurrentCard
+                            Return AllPlayers.FindCardByKind(hand, MyForm.RufAs.CardType, 7, 10)
                         End If
                     End If
 
@@ -194,13 +180,11 @@ Namespace Extensions
                 If hand.GetHandString IsNot Nothing Then
                     If AllPlayers.FindCardByKind(hand, MyForm.RufAs.CardType, 4, 0).CardType = MyForm.RufAs.CardType Then
                         If MyForm.sRufAs IsNot Nothing Then
-                            If hand.GetHandString.ToString.Contains(MyForm.sRufAs) = False Then
-                                CurrentCard = AllPlayers.FindCardByKind(hand, MyForm.RufAs.CardType, 4, 0)
-                                Return CurrentCard
+                            If hand.GetHandString.Contains(MyForm.sRufAs) = False Then
+                                Return AllPlayers.FindCardByKind(hand, MyForm.RufAs.CardType, 4, 0)
                             End If
                         Else
-                            CurrentCard = AllPlayers.FindCardByKind(hand, MyForm.RufAs.CardType, 4, 0)
-                            Return CurrentCard
+                            Return AllPlayers.FindCardByKind(hand, MyForm.RufAs.CardType, 4, 0)
                         End If
                     End If
 

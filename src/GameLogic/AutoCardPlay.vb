@@ -225,8 +225,6 @@ Namespace GameLogic
         Public Function SelectBestFirstCard(CardsPanel As Object, PlayerID As Integer, DeclarerID As Integer, GameStatus As Object,
                                    sHandCards As Object, TrumpID As Integer, hand As HandCards, Wnd As MainWindow, LeadSuitID As Integer) As PlayingCard
             Dim BestCard As PlayingCard
-            Dim FirstCard1 As PlayingCard
-            Dim s As New Schafkopf
             If hand Is Nothing Then MessageBox.Show("AutoCardPlay 233 hand Is Nothing")
 
             hc = hand
@@ -273,8 +271,7 @@ Namespace GameLogic
                         BestCard = TeamDeclarer.SelectFirstCardTrumpCheck_TD(hc, Wnd, CardsPanel, TrumpID, LeadSuitID)
                     End If
                     If BestCard IsNot Nothing Then
-                        FirstCard1 = BestCard
-                        Return FirstCard1
+                        Return BestCard
                     End If
                 End If
             End If
@@ -296,8 +293,7 @@ Namespace GameLogic
                 BestCard = AllPlayers.CaseFindFirstCardIsNothing(hc, Wnd, CardsPanel, TrumpID, LeadSuitID)
             End If
 
-            FirstCard1 = BestCard
-            Return FirstCard1
+            Return BestCard
 
         End Function
 
@@ -309,7 +305,6 @@ Namespace GameLogic
                              sHandCards As Object, TrumpID As Integer, hand As HandCards, Wnd As MainWindow, LeadSuitID As Integer) As Object
             Dim sWinner As String
             Dim iWinner As Integer
-            Dim s As New Schafkopf
             sWinner = Wnd.TrickState.GetWinnerCard.ToString
             iWinner = Wnd.TrickState.CurrentTrickWinner
 
@@ -761,12 +756,12 @@ Namespace GameLogic
         ''' </summary>
         Public Function ContainsHandCardsStandardTrumps(sHandCards As String) As Boolean
             If sHandCards IsNot Nothing Then
-                If sHandCards.ToString.Contains("7") Then Return True
-                If sHandCards.ToString.Contains("8") Then Return True
-                If sHandCards.ToString.Contains("9") Then Return True
-                If sHandCards.ToString.Contains("K") Then Return True
-                If sHandCards.ToString.Contains("10") Then Return True
-                If sHandCards.ToString.Contains("A") Then
+                If sHandCards.Contains("7") Then Return True
+                If sHandCards.Contains("8") Then Return True
+                If sHandCards.Contains("9") Then Return True
+                If sHandCards.Contains("K") Then Return True
+                If sHandCards.Contains("10") Then Return True
+                If sHandCards.Contains("A") Then
                     Return True
                 End If
             End If

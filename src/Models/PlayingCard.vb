@@ -136,7 +136,7 @@ Public Class PlayingCard
     ''' Shared callback for both CardValue and CardTemplates changes.
     ''' </summary>
     Private Shared Sub UpdateTemplate(ByVal d As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
-        Dim c As PlayingCard = If(TypeOf d Is PlayingCard, CType(d, PlayingCard), Nothing)
+        Dim c As PlayingCard = TryCast(d, PlayingCard)
         c.UpdateTemplate()
     End Sub
 
@@ -179,7 +179,7 @@ Public Class PlayingCard
                     ' Figures 2 and 3 rank above every other card. Ties within a figure are broken
                     ' by colour number, e.g. figure 3 of colour 2 gives 3002.
                     If sichtbareFigur = 2 OrElse sichtbareFigur = 3 Then
-                        sichtbarerWert = 1000 * sichtbareFigur + CInt(Me.Color)
+                        sichtbarerWert = 1000 * sichtbareFigur + Me.Color
                     ElseIf Me.Color = trump AndAlso sichtbareFigur = 4 Then
                         sichtbarerWert = 545 + sichtbareFigur
                     ElseIf Me.Color = trump Then
@@ -187,27 +187,27 @@ Public Class PlayingCard
                     ElseIf firstCard IsNot Nothing AndAlso Me.Color <> firstCard.Color Then
                         sichtbarerWert = 0
                     ElseIf sichtbareFigur = 4 Then
-                        sichtbarerWert = CInt(Me.Color) + 45 + sichtbareFigur
+                        sichtbarerWert = Me.Color + 45 + sichtbareFigur
                     Else
-                        sichtbarerWert = CInt(Me.Color) + 5 * sichtbareFigur
+                        sichtbarerWert = Me.Color + 5 * sichtbareFigur
                     End If
 
                 ' In Wenz only figure 2 is above the rest, and no trump colour is used.
                 Case GameMode.Wenz
                     If sichtbareFigur = 2 Then
-                        sichtbarerWert = 1000 * sichtbareFigur + CInt(Me.Color)
+                        sichtbarerWert = 1000 * sichtbareFigur + Me.Color
                     ElseIf firstCard IsNot Nothing AndAlso Me.Color <> firstCard.Color Then
                         sichtbarerWert = 0
                     ElseIf sichtbareFigur = 4 OrElse sichtbareFigur = 3 Then
-                        sichtbarerWert = CInt(Me.Color) + 45 + sichtbareFigur
+                        sichtbarerWert = Me.Color + 45 + sichtbareFigur
                     Else
-                        sichtbarerWert = CInt(Me.Color) + 5 * sichtbareFigur
+                        sichtbarerWert = Me.Color + 5 * sichtbareFigur
                     End If
 
                 ' Ranks exactly as in Sauspiel, using the solo's trump colour.
                 Case GameMode.Farbsolo
                     If sichtbareFigur = 2 OrElse sichtbareFigur = 3 Then
-                        sichtbarerWert = 1000 * sichtbareFigur + CInt(Me.Color)
+                        sichtbarerWert = 1000 * sichtbareFigur + Me.Color
                     ElseIf Me.Color = trump AndAlso sichtbareFigur = 4 Then
                         sichtbarerWert = 545 + sichtbareFigur
                     ElseIf Me.Color = trump Then
@@ -215,9 +215,9 @@ Public Class PlayingCard
                     ElseIf firstCard IsNot Nothing AndAlso Me.Color <> firstCard.Color Then
                         sichtbarerWert = 0
                     ElseIf sichtbareFigur = 4 Then
-                        sichtbarerWert = CInt(Me.Color) + 45 + sichtbareFigur
+                        sichtbarerWert = Me.Color + 45 + sichtbareFigur
                     Else
-                        sichtbarerWert = CInt(Me.Color) + 5 * sichtbareFigur
+                        sichtbarerWert = Me.Color + 5 * sichtbareFigur
                     End If
 
             End Select
