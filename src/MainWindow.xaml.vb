@@ -182,22 +182,22 @@ Partial Public Class MainWindow
             playerid = i Mod 4
 
             If playerid = 0 Then
-                tempCard.CardOwner = 0
+                tempCard.CardOwner = CardOwner.North
                 Hand0.AddCard(tempCard)
             End If
 
             If playerid = 1 Then
-                tempCard.CardOwner = 1
+                tempCard.CardOwner = CardOwner.East
                 Hand1.AddCard(tempCard)
             End If
 
             If playerid = 2 Then
-                tempCard.CardOwner = 2
+                tempCard.CardOwner = CardOwner.South
                 Hand2.AddCard(tempCard)
             End If
 
             If playerid = 3 Then
-                tempCard.CardOwner = 3
+                tempCard.CardOwner = CardOwner.West
                 Hand3.AddCard(tempCard)
             End If
 
@@ -321,7 +321,7 @@ Partial Public Class MainWindow
         Try
             ' Only South's cards react to clicks. The other seats play through
             ' AutoPlaceCardOnTable.
-            If sender.CardOwner = 2 Then
+            If sender.CardOwner = CardOwner.South Then
 
                 If processing Or GameOver Then
                     Exit Sub
@@ -350,52 +350,52 @@ Partial Public Class MainWindow
                 Dim StrCardValue As String
                 Dim StrOwner As String
 
-                If sender.CardType = 0 Then
+                If sender.CardType = CardType.Ring Then
                     StrCardTypeSymbol = "Ꚛ"
                 End If
-                If sender.CardType = 1 Then
+                If sender.CardType = CardType.Heart Then
                     StrCardTypeSymbol = "♥"
                 End If
 
-                If sender.CardType = 2 Then
+                If sender.CardType = CardType.Spade Then
                     StrCardTypeSymbol = "♠"
                 End If
 
-                If sender.CardType = 3 Then
+                If sender.CardType = CardType.Acorn Then
                     StrCardTypeSymbol = "Ⴖ"
                 End If
 
                 StrCardValue = sender.CardValue
 
-                If sender.CardValue = 2 Then
+                If sender.CardValue = CardValue.Under Then
                     StrCardValue = "U"
                 End If
 
-                If sender.CardValue = 3 Then
+                If sender.CardValue = CardValue.Over Then
                     StrCardValue = "O"
                 End If
 
-                If sender.CardValue = 4 Then
+                If sender.CardValue = CardValue.King Then
                     StrCardValue = "K"
                 End If
 
-                If sender.CardValue = 11 Then
+                If sender.CardValue = CardValue.Ace Then
                     StrCardValue = "A"
                 End If
 
-                If sender.CardOwner = 0 Then
+                If sender.CardOwner = CardOwner.North Then
                     StrOwner = "North"
                 End If
 
-                If sender.CardOwner = 1 Then
+                If sender.CardOwner = CardOwner.East Then
                     StrOwner = "East   "
                 End If
 
-                If sender.CardOwner = 2 Then
+                If sender.CardOwner = CardOwner.South Then
                     StrOwner = "South"
                 End If
 
-                If sender.CardOwner = 3 Then
+                If sender.CardOwner = CardOwner.West Then
                     StrOwner = "West  "
                 End If
 
@@ -403,7 +403,7 @@ Partial Public Class MainWindow
                 If sender.CardType = RufAs.CardType AndAlso sender.CardShortName = "A" Then
                     If GameModus = GameMode.AssenSpiel Then
                         RufAs.IsAlreadyPlayed = True
-                        RufAs.CardOwner = 2
+                        RufAs.CardOwner = CardOwner.South
                         iCoSpieler = 2
                     End If
                 End If
@@ -415,7 +415,7 @@ Partial Public Class MainWindow
                 HistoryTextBox.ScrollToEnd()
 
                 sender.IsAlreadyPlayed = True
-                If sender.CardOwner = 2 Then Hand2.RemoveCard(sender)
+                If sender.CardOwner = CardOwner.South Then Hand2.RemoveCard(sender)
                 Hand4.AddCard(sender)
 
                 ' DoEvents pumps queued clicks while this handler is still running, so the
@@ -461,7 +461,7 @@ Partial Public Class MainWindow
                 If totalMove Mod 4 = 1 Then
                     sWenz = ""
                     sOber = ""
-                    If sender.CardValue = 2 Or sender.CardValue = 3 Then
+                    If sender.CardValue = CardValue.Under Or sender.CardValue = CardValue.Over Then
 
                         If sk.trumpCardSuit <> "Wenz" Then
                             If totalMove Mod 4 = 1 Then sk.leadSuit = sk.trumpCard
@@ -471,7 +471,7 @@ Partial Public Class MainWindow
                         sk.leadSuit = sender.CardType
                     End If
 
-                    If sender.CardValue = 2 Then
+                    If sender.CardValue = CardValue.Under Then
 
                         If sk.trumpCardSuit = "Wenz" Then
                             If totalMove Mod 4 = 1 Then sk.leadSuit = sk.trumpCard
@@ -888,10 +888,10 @@ Partial Public Class MainWindow
         End If
 
         ' The card's owner decides which hand it is removed from.
-        If CurrentCard.CardOwner = 0 Then PlayersArr(0).RemoveCard(CurrentCard)
-        If CurrentCard.CardOwner = 1 Then PlayersArr(1).RemoveCard(CurrentCard)
-        If CurrentCard.CardOwner = 2 Then PlayersArr(2).RemoveCard(CurrentCard)
-        If CurrentCard.CardOwner = 3 Then PlayersArr(3).RemoveCard(CurrentCard)
+        If CurrentCard.CardOwner = CardOwner.North Then PlayersArr(0).RemoveCard(CurrentCard)
+        If CurrentCard.CardOwner = CardOwner.East Then PlayersArr(1).RemoveCard(CurrentCard)
+        If CurrentCard.CardOwner = CardOwner.South Then PlayersArr(2).RemoveCard(CurrentCard)
+        If CurrentCard.CardOwner = CardOwner.West Then PlayersArr(3).RemoveCard(CurrentCard)
 
         TrickState.AddCard(CurrentCard)
 
@@ -911,52 +911,52 @@ Partial Public Class MainWindow
         If CurrentCard IsNot Nothing Then
 
 
-            If CurrentCard.CardType = 0 Then
+            If CurrentCard.CardType = CardType.Ring Then
                 StrCardTypeSymbol = "Ꚛ"
             End If
-            If CurrentCard.CardType = 1 Then
+            If CurrentCard.CardType = CardType.Heart Then
                 StrCardTypeSymbol = "♥"
             End If
 
-            If CurrentCard.CardType = 2 Then
+            If CurrentCard.CardType = CardType.Spade Then
                 StrCardTypeSymbol = "♠"
             End If
 
-            If CurrentCard.CardType = 3 Then
+            If CurrentCard.CardType = CardType.Acorn Then
                 StrCardTypeSymbol = "Ⴖ"
             End If
 
             StrCardValue = CurrentCard.CardValue
 
-            If CurrentCard.CardValue = 2 Then
+            If CurrentCard.CardValue = CardValue.Under Then
                 StrCardValue = "U"
             End If
 
-            If CurrentCard.CardValue = 3 Then
+            If CurrentCard.CardValue = CardValue.Over Then
                 StrCardValue = "O"
             End If
 
-            If CurrentCard.CardValue = 4 Then
+            If CurrentCard.CardValue = CardValue.King Then
                 StrCardValue = "K"
             End If
 
-            If CurrentCard.CardValue = 11 Then
+            If CurrentCard.CardValue = CardValue.Ace Then
                 StrCardValue = "A"
             End If
 
-            If CurrentCard.CardOwner = 0 Then
+            If CurrentCard.CardOwner = CardOwner.North Then
                 StrOwner = "North"
             End If
 
-            If CurrentCard.CardOwner = 1 Then
+            If CurrentCard.CardOwner = CardOwner.East Then
                 StrOwner = "East   "
             End If
 
-            If CurrentCard.CardOwner = 2 Then
+            If CurrentCard.CardOwner = CardOwner.South Then
                 StrOwner = "South"
             End If
 
-            If CurrentCard.CardOwner = 3 Then
+            If CurrentCard.CardOwner = CardOwner.West Then
                 StrOwner = "West  "
             End If
         End If
@@ -996,7 +996,7 @@ Partial Public Class MainWindow
         If totalMove Mod 4 = 1 Then
             sWenz = ""
             sOber = ""
-            If CurrentCard.CardValue = 2 Or CurrentCard.CardValue = 3 Then
+            If CurrentCard.CardValue = CardValue.Under Or CurrentCard.CardValue = CardValue.Over Then
 
                 If sk.trumpCardSuit <> "Wenz" Then
                     If totalMove Mod 4 = 1 Then sk.leadSuit = sk.trumpCard
@@ -1006,7 +1006,7 @@ Partial Public Class MainWindow
                 sk.leadSuit = CurrentCard.CardType
             End If
 
-            If CurrentCard.CardValue = 2 Then
+            If CurrentCard.CardValue = CardValue.Under Then
 
                 If sk.trumpCardSuit = "Wenz" Then
                     If totalMove Mod 4 = 1 Then sk.leadSuit = sk.trumpCard
@@ -1098,18 +1098,18 @@ Partial Public Class MainWindow
         ' it as played and its second lead marks it as played twice. Unter and Ober leads are not
         ' counted for their suit.
         If ShellsColor.IsAlreadyPlayed = True Then
-            If sender.CardType = 0 Then
-                If Not sender.CardValue = 2 Then
-                    If Not sender.CardValue = 3 Then
+            If sender.CardType = CardType.Ring Then
+                If Not sender.CardValue = CardValue.Under Then
+                    If Not sender.CardValue = CardValue.Over Then
                         ShellsColor.IsPlayedTwice = True
                     End If
                 End If
             End If
         End If
 
-        If sender.CardType = 0 Then
-            If Not sender.CardValue = 2 Then
-                If Not sender.CardValue = 3 Then
+        If sender.CardType = CardType.Ring Then
+            If Not sender.CardValue = CardValue.Under Then
+                If Not sender.CardValue = CardValue.Over Then
                     ShellsColor.IsAlreadyPlayed = True
                 End If
             End If
@@ -1117,54 +1117,54 @@ Partial Public Class MainWindow
 
 
         If HeartsColor.IsAlreadyPlayed = True Then
-            If sender.CardType = 1 Then
-                If Not sender.CardValue = 2 Then
-                    If Not sender.CardValue = 3 Then
+            If sender.CardType = CardType.Heart Then
+                If Not sender.CardValue = CardValue.Under Then
+                    If Not sender.CardValue = CardValue.Over Then
                         HeartsColor.IsPlayedTwice = True
                     End If
                 End If
             End If
         End If
 
-        If sender.CardType = 1 Then
-            If Not sender.CardValue = 2 Then
-                If Not sender.CardValue = 3 Then
+        If sender.CardType = CardType.Heart Then
+            If Not sender.CardValue = CardValue.Under Then
+                If Not sender.CardValue = CardValue.Over Then
                     HeartsColor.IsAlreadyPlayed = True
                 End If
             End If
         End If
 
         If SpadesColor.IsAlreadyPlayed = True Then
-            If sender.CardType = 2 Then
-                If Not sender.CardValue = 2 Then
-                    If Not sender.CardValue = 3 Then
+            If sender.CardType = CardType.Spade Then
+                If Not sender.CardValue = CardValue.Under Then
+                    If Not sender.CardValue = CardValue.Over Then
                         SpadesColor.IsPlayedTwice = True
                     End If
                 End If
             End If
         End If
 
-        If sender.CardType = 2 Then
-            If Not sender.CardValue = 2 Then
-                If Not sender.CardValue = 3 Then
+        If sender.CardType = CardType.Spade Then
+            If Not sender.CardValue = CardValue.Under Then
+                If Not sender.CardValue = CardValue.Over Then
                     SpadesColor.IsAlreadyPlayed = True
                 End If
             End If
         End If
 
         If AcornColor.IsAlreadyPlayed = True Then
-            If sender.CardType = 3 Then
-                If Not sender.CardValue = 2 Then
-                    If Not sender.CardValue = 3 Then
+            If sender.CardType = CardType.Acorn Then
+                If Not sender.CardValue = CardValue.Under Then
+                    If Not sender.CardValue = CardValue.Over Then
                         AcornColor.IsPlayedTwice = True
                     End If
                 End If
             End If
         End If
 
-        If sender.CardType = 3 Then
-            If Not sender.CardValue = 2 Then
-                If Not sender.CardValue = 3 Then
+        If sender.CardType = CardType.Acorn Then
+            If Not sender.CardValue = CardValue.Under Then
+                If Not sender.CardValue = CardValue.Over Then
                     AcornColor.IsAlreadyPlayed = True
 
                 End If

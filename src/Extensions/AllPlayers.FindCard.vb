@@ -10,18 +10,18 @@ Partial Module AllPlayers
     Public Function CaseFindFirstCardIsNothing(hc As HandCards, Wnd As MainWindow, CardsPanel As Object, TrumpID As Integer, LeadSuitID As Integer) As PlayingCard
         ' LastOfSuit holds trump cards valued above 3, excluding the Ten, highest first. Only
         ' whether it holds any card matters here.
-        Dim LastOfSuit = (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = TrumpID Where card.CardValue <> CardValue.Ten Where card.CardValue > 3)
+        Dim LastOfSuit = (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = TrumpID Where card.CardValue <> CardValue.Ten Where card.CardValue > CardValue.Over)
 
         If LastOfSuit.FirstOrDefault IsNot Nothing Then
             ' With such a trump in hand, lead the highest lead-suit card above 3 that is not a
             ' Ten. This gives Nothing when no lead-suit card qualifies.
-            Return (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = LeadSuitID Where card.CardValue <> CardValue.Ten Where card.CardValue > 3).FirstOrDefault
+            Return (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = LeadSuitID Where card.CardValue <> CardValue.Ten Where card.CardValue > CardValue.Over).FirstOrDefault
         Else
-            Dim HighestCard = (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = LeadSuitID Where card.CardValue > 3).FirstOrDefault
+            Dim HighestCard = (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = LeadSuitID Where card.CardValue > CardValue.Over).FirstOrDefault
             If HighestCard IsNot Nothing Then
                 ' Any lead-suit card above 3, even a Ten, switches the pick to the highest
                 ' non-trump card above 3, whatever its suit.
-                Return (From card In hc.Cards Order By card.CardValue Descending Where card.CardType <> TrumpID Where card.CardValue > 3).FirstOrDefault
+                Return (From card In hc.Cards Order By card.CardValue Descending Where card.CardType <> TrumpID Where card.CardValue > CardValue.Over).FirstOrDefault
             Else
                 If (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = LeadSuitID).FirstOrDefault IsNot Nothing Then
                     Return (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = LeadSuitID).FirstOrDefault

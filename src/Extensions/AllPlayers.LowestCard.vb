@@ -14,26 +14,26 @@ Partial Module AllPlayers
             'Lowest Trump Card
             Dim LowestCard As PlayingCard = hand.Cards.OrderBy(Function(card) card.CardRatedValue).
             Where(Function(card) card.CardType = suit).
-            Where(Function(card) card.CardValue <> "2").
-            Where(Function(card) card.CardValue <> "3").
+            Where(Function(card) card.CardValue <> CardValue.Under).
+            Where(Function(card) card.CardValue <> CardValue.Over).
             Where(Function(card) card.CardRatedValue >= 0).
             FirstOrDefault()
 
             If LowestCard IsNot Nothing Then
-                ' Cards valued "2" or "3" and negative ratings are never chosen; from ratings 5
+                ' Unders, Overs and negative ratings are never chosen; from ratings 5
                 ' and 1 of the suit, the 1 is returned.
                 Return hand.Cards.OrderBy(Function(card) card.CardRatedValue).
             Where(Function(card) card.CardType = suit).
-            Where(Function(card) card.CardValue <> "2").
-            Where(Function(card) card.CardValue <> "3").
+            Where(Function(card) card.CardValue <> CardValue.Under).
+            Where(Function(card) card.CardValue <> CardValue.Over).
             Where(Function(card) card.CardRatedValue >= 0).
             FirstOrDefault()
             Else
                 'Trumpfunter
                 Return hand.Cards.OrderBy(Function(card) card.CardRatedValue).
             Where(Function(card) card.CardType = suit).
-            Where(Function(card) card.CardValue <> "2").
-            Where(Function(card) card.CardValue <> "3").
+            Where(Function(card) card.CardValue <> CardValue.Under).
+            Where(Function(card) card.CardValue <> CardValue.Over).
             Where(Function(card) card.CardRatedValue >= 0).
             FirstOrDefault()
             End If

@@ -15,14 +15,14 @@ Partial Module AllPlayers
             ' Ascending order picks the lowest-valued card above 9 in the led suit, not the
             ' highest. Trump-suit cards are excluded, so this finds nothing when trump is led.
             Dim CardSchmear = hand.Cards.OrderBy(Function(card) card.CardValue).
-                                         Where(Function(card) card.CardValue > 9).
+                                         Where(Function(card) card.CardValue > CardValue.Nine).
                                          Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                          FirstOrDefault
             If Not CardSchmear Is Nothing Then
                 ' Repeats the query above. Both must keep the same filters, or the null check no
                 ' longer guards this result.
                 Return hand.Cards.OrderBy(Function(card) card.CardValue).
-                                  Where(Function(card) card.CardValue > 9).
+                                  Where(Function(card) card.CardValue > CardValue.Nine).
                                   Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                   FirstOrDefault
             End If
@@ -45,12 +45,12 @@ Partial Module AllPlayers
         If Not TrumpCardID = 4 Then 'Wenn der TrumpCard nicht das blatt ist,
             ' Ascending order again, so this gives the cheapest led-suit card above 3.
             Dim CardSchmear = hand.Cards.OrderBy(Function(card) card.CardValue).
-                                         Where(Function(card) card.CardValue > 3).
+                                         Where(Function(card) card.CardValue > CardValue.Over).
                                          Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                          FirstOrDefault
             If Not CardSchmear Is Nothing Then
                 Return hand.Cards.OrderBy(Function(card) card.CardValue).
-                                  Where(Function(card) card.CardValue > 3).
+                                  Where(Function(card) card.CardValue > CardValue.Over).
                                   Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                   FirstOrDefault
 
@@ -91,13 +91,13 @@ Partial Module AllPlayers
 
         If (Not TrumpCardID = 4) And (suit = TrumpCardID) Then 'Wenn Spieler Trumpf anspielt
             Dim CardSchmear = hand.Cards.OrderByDescending(Function(card) card.CardValue).
-                                         Where(Function(card) card.CardValue > 3).
+                                         Where(Function(card) card.CardValue > CardValue.Over).
                                          Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                          FirstOrDefault
             If Not CardSchmear Is Nothing Then
 
                 Return hand.Cards.OrderByDescending(Function(card) card.CardValue).
-                                  Where(Function(card) card.CardValue > 3).
+                                  Where(Function(card) card.CardValue > CardValue.Over).
                                   Where(Function(card) card.CardType = suit AndAlso Not card.CardType = TrumpCardID).
                                   FirstOrDefault 'blatt
 
@@ -110,7 +110,7 @@ Partial Module AllPlayers
         ' 2.
         If TrumpCardID = 4 Then 'Wenn TrumpCard blatt ist,
             Return (From card In hand.Cards Order By card.CardRatedValue Descending
-                    Where card.CardType = suit).Where(Function(card) card.CardValue > 2).
+                    Where card.CardType = suit).Where(Function(card) card.CardValue > CardValue.Under).
                                                FirstOrDefault
 
         End If

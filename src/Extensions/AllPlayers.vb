@@ -113,28 +113,28 @@ Namespace Extensions
             Where(Function(card) card.CardType = LeadSuitID).
             Where(Function(card) card.CardValue <> CardValue.Under).
             Where(Function(card) card.CardValue <> CardValue.Over).
-            Where(Function(card) card.CardValue < 10).FirstOrDefault IsNot Nothing Then
+            Where(Function(card) card.CardValue < CardValue.Ten).FirstOrDefault IsNot Nothing Then
                 FoundCard = hc.Cards.OrderBy(Function(card) card.CardValue).
             Where(Function(card) card.CardType = LeadSuitID).
             Where(Function(card) card.CardValue <> CardValue.Under).
             Where(Function(card) card.CardValue <> CardValue.Over).
-            Where(Function(card) card.CardValue < 10).FirstOrDefault
+            Where(Function(card) card.CardValue < CardValue.Ten).FirstOrDefault
             Else
                 If hc.Cards.OrderBy(Function(card) card.CardValue).
                 Where(Function(card) card.CardType = LeadSuitID).
-                Where(Function(card) card.CardValue < 10).FirstOrDefault IsNot Nothing Then
+                Where(Function(card) card.CardValue < CardValue.Ten).FirstOrDefault IsNot Nothing Then
                     ' This step orders by CardRatedValue, unlike the CardValue order used in the
                     ' existence test above.
                     FoundCard = hc.Cards.OrderBy(Function(card) card.CardRatedValue).
                     Where(Function(card) card.CardType = LeadSuitID).
-                    Where(Function(card) card.CardValue < 10).FirstOrDefault
+                    Where(Function(card) card.CardValue < CardValue.Ten).FirstOrDefault
                 Else
                     If hc.Cards.OrderBy(Function(card) card.CardValue).
                         Where(Function(card) card.CardType = LeadSuitID).
-                        Where(Function(card) card.CardValue < 11).FirstOrDefault IsNot Nothing Then
+                        Where(Function(card) card.CardValue < CardValue.Ace).FirstOrDefault IsNot Nothing Then
                         FoundCard = hc.Cards.OrderBy(Function(card) card.CardRatedValue).
                                         Where(Function(card) card.CardType = LeadSuitID).
-                                        Where(Function(card) card.CardValue < 11).FirstOrDefault
+                                        Where(Function(card) card.CardValue < CardValue.Ace).FirstOrDefault
                     Else
                         If hc.Cards.OrderByDescending(Function(card) card.CardValue).Where(Function(card) card.CardType = LeadSuitID).FirstOrDefault IsNot Nothing Then
                             FoundCard = hc.Cards.OrderByDescending(Function(card) card.CardValue).

@@ -6,8 +6,8 @@ Namespace Extensions
     Friend Module TeamOpponent
 
         ''' <summary>
-        ''' Priority order is a card from SearchCalledAce, then PlayNonAceCards, then the card found
-        ''' by kind 11. That last card is used only if it is not trump and this player does not own
+        ''' Priority order is a card from SearchCalledAce, then PlayNonAceCards, then the Ace found
+        ''' by FindCardByKind. That last card is used only if it is not trump and this player does not own
         ''' the called ace. CardsPanel and LeadSuitID are not read.
         ''' </summary>
         Public Function SelectFirstCardCallAceCheck_TO(hc As Models.HandCards, Wnd As MainWindow, CardsPanel As Object, TrumpID As Integer, LeadSuitID As Integer) As Models.PlayingCard
@@ -25,11 +25,11 @@ Namespace Extensions
             End If
 
 
-            If selectedCard Is Nothing And AllPlayers.FindCardByKind(hc, 11) IsNot Nothing Then
-                If AllPlayers.FindCardByKind(hc, 11).CardType <> TrumpID Then
+            If selectedCard Is Nothing And AllPlayers.FindCardByKind(hc, Models.CardValue.Ace) IsNot Nothing Then
+                If AllPlayers.FindCardByKind(hc, Models.CardValue.Ace).CardType <> TrumpID Then
                     ' play unter if it is not trump
                     If Wnd.RufAs.CardOwner <> hc.PlayerID Then
-                        selectedCard = AllPlayers.FindCardByKind(hc, 11)
+                        selectedCard = AllPlayers.FindCardByKind(hc, Models.CardValue.Ace)
                     End If
                 End If
             End If
@@ -98,7 +98,7 @@ Namespace Extensions
                             If itm.CardType = TrumpID Then
                                 tempCard = CType(itm, Models.PlayingCard)
                                 If tempCard IsNot Nothing Then
-                                    If tempCard.CardValue > 3 Then
+                                    If tempCard.CardValue > Models.CardValue.Over Then
                                         Return tempCard
                                     End If
                                 End If

@@ -132,7 +132,7 @@ Namespace GameLogic
                             If Wnd.TrickHistory.OnePrevCardContainsO = False And hc.GetHandTrumpCount(hc, TrumpID) > 1 Or Wnd.GameModus = GameMode.Solo Then FirstCard1 = AllPlayers.GetHighestCard(hc, TrumpID, TrumpID)
                             If Wnd.TrickHistory.OnePrevCardContainsO = True And Wnd.GameModus = GameMode.AssenSpiel And hc.GetHandTrumpCount(hc, TrumpID) > 1 Then
                                 If AllPlayers.GetLowTrumpCard(hc, TrumpID, TrumpID) IsNot Nothing Then
-                                    If AllPlayers.GetLowTrumpCard(hc, TrumpID, TrumpID).CardValue < 10 Then
+                                    If AllPlayers.GetLowTrumpCard(hc, TrumpID, TrumpID).CardValue < CardValue.Ten Then
                                         FirstCard1 = AllPlayers.GetLowTrumpCard(hc, TrumpID, TrumpID)
                                     End If
                                 End If
@@ -237,12 +237,12 @@ Namespace GameLogic
 
             If FirstCardCurrentTrick.Count > 0 Then
                 If hc.HandIsInTeamDeclarer Then
-                    ' For the declarer holding an ace in tricks 6 to 8, the kind-11 card is chosen
+                    ' For the declarer holding an ace in tricks 6 to 8, the Ace is chosen
                     ' only if it is of the lead suit.
                     If sHandCards.ToString.Contains("A") And DeclarerID = PlayerID Then
                         If Wnd.iTricks = 6 Or Wnd.iTricks = 7 Or Wnd.iTricks = 8 Then
-                            If AllPlayers.FindCardByKind(hc, 11) IsNot Nothing Then
-                                If AllPlayers.FindCardByKind(hc, 11).CardType = LeadSuitID Then BestCard = AllPlayers.FindCardByKind(hc, 11)
+                            If AllPlayers.FindCardByKind(hc, CardValue.Ace) IsNot Nothing Then
+                                If AllPlayers.FindCardByKind(hc, CardValue.Ace).CardType = LeadSuitID Then BestCard = AllPlayers.FindCardByKind(hc, CardValue.Ace)
                             End If
                         End If
                     Else

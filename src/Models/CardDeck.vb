@@ -65,16 +65,16 @@ Namespace Models
                     If c.CardType = CardType.Ring Then
                         ' Each suit gets a distinct Color code, from 100 for Ring to 400 for
                         ' Acorn.
-                        c.Color = 100
+                        c.Color = Color.Ring
                     End If
                     If c.CardType = CardType.Heart Then
-                        c.Color = 200
+                        c.Color = Color.Heart
                     End If
                     If c.CardType = CardType.Spade Then
-                        c.Color = 300
+                        c.Color = Color.Spade
                     End If
                     If c.CardType = CardType.Acorn Then
-                        c.Color = 400
+                        c.Color = Color.Acorn
                     End If
                     ' Values without a case below keep their enum name as the short name.
                     c.CardShortName = c.CardValue.ToString
