@@ -315,7 +315,7 @@ Partial Public Class MainWindow
     Private Sub card_Click(ByVal sender As Object, e As EventArgs)
         Dim AutoCards As GameLogic.AutoCardPlay = New GameLogic.AutoCardPlay(sk.trumpCard, Me)
 
-        Dim test As Object = New ListBox() {ListBox0, ListBox1, ListBox2, ListBox3}
+        Dim ListBoxes As Object = New ListBox() {ListBox0, ListBox1, ListBox2, ListBox3}
         Dim PlayersArr As HandCards() = {Hand0, Hand1, Hand2, Hand3}
 
         Try
@@ -535,7 +535,7 @@ Partial Public Class MainWindow
                         processing = False
                         If nextMove = 2 Then Exit Sub
                     End If
-                    If nextMove = j Then AutoCards.SelectCard(PlayersArr(nextMove), nextMove, sk.declarer, GameStatus, test(nextMove), sk.trumpCard, Nothing, Me, sk.leadSuit)
+                    If nextMove = j Then AutoCards.SelectCard(PlayersArr(nextMove), nextMove, sk.declarer, GameStatus, ListBoxes(nextMove), sk.trumpCard, Nothing, Me, sk.leadSuit)
 
                     If nextMove = j AndAlso j > 0 Then GameStatus = GameState.AnotherCardInTrick
 
@@ -657,7 +657,7 @@ Partial Public Class MainWindow
     Private Function winningCard() As Integer
         Dim currentWinner As Integer
         currentWinner = 0
-        Dim currentMiglied As Integer
+        Dim currentPosition As Integer
 
         ' Indexing Cards(0) to Cards(3) requires a complete trick. This is only called once the
         ' fourth card has been added.
@@ -670,9 +670,9 @@ Partial Public Class MainWindow
 
         ' Keeps the strongest card seen so far and replaces it whenever IsCardLower says the next
         ' card beats it. Position 0 is the lead, so ties go to the earlier card.
-        For currentMiglied = 0 To TrickState.CountCardsInTrick - 2
-            If TrickState.IsCardLower(SC(currentWinner), SC(currentMiglied + 1)) Then
-                currentWinner = currentMiglied + 1
+        For currentPosition = 0 To TrickState.CountCardsInTrick - 2
+            If TrickState.IsCardLower(SC(currentWinner), SC(currentPosition + 1)) Then
+                currentWinner = currentPosition + 1
             End If
         Next
 
@@ -689,14 +689,13 @@ Partial Public Class MainWindow
     End Function
 
     ''' <summary>
-    ''' The parameter is any seat to move, not only the dealer. Values outside 0 to 3 leave the
-    ''' label unchanged.
+    ''' Seats outside 0 to 3 leave the label unchanged.
     ''' </summary>
-    Private Sub updateTurnToMoveMessage(ByVal iGeber As Integer)
-        If iGeber = 0 Then label1.Content = " Waiting for Card from Player:  North"
-        If iGeber = 1 Then label1.Content = " Waiting for Card from Player:  East"
-        If iGeber = 2 Then label1.Content = " Waiting for Card from Player:  South"
-        If iGeber = 3 Then label1.Content = " Waiting for Card from Player:  West"
+    Private Sub updateTurnToMoveMessage(ByVal iPlayer As Integer)
+        If iPlayer = 0 Then label1.Content = " Waiting for Card from Player:  North"
+        If iPlayer = 1 Then label1.Content = " Waiting for Card from Player:  East"
+        If iPlayer = 2 Then label1.Content = " Waiting for Card from Player:  South"
+        If iPlayer = 3 Then label1.Content = " Waiting for Card from Player:  West"
     End Sub
 
     ''' <summary>
@@ -711,7 +710,7 @@ Partial Public Class MainWindow
         GameStatus = GameState.FirstCardInTrick
 
         Dim AutoCardsCB As GameLogic.AutoCardPlay = New GameLogic.AutoCardPlay(sk.trumpCard, Me)
-        Dim testCB As Object = New ListBox() {ListBox0, ListBox1, ListBox2, ListBox3}
+        Dim ListBoxesCB As Object = New ListBox() {ListBox0, ListBox1, ListBox2, ListBox3}
         Dim PlayersArrCB As HandCards() = {Hand0, Hand1, Hand2, Hand3}
 
         Dim i As Integer
@@ -725,7 +724,7 @@ Partial Public Class MainWindow
                 processing = False
                 If nextMove = 2 Then Exit Sub
             End If
-            If nextMove = i Then AutoCardsCB.SelectCard(PlayersArrCB(nextMove), nextMove, sk.declarer, GameStatus, testCB(nextMove), sk.trumpCard, Nothing, Me, sk.leadSuit)
+            If nextMove = i Then AutoCardsCB.SelectCard(PlayersArrCB(nextMove), nextMove, sk.declarer, GameStatus, ListBoxesCB(nextMove), sk.trumpCard, Nothing, Me, sk.leadSuit)
             If nextMove = i AndAlso i > 0 Then GameStatus = GameState.AnotherCardInTrick
 
         Next
@@ -861,7 +860,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Public Sub AutoPlaceCardOnTable(CurrentCard As PlayingCard, PlayerID As Integer)
         Dim AutoCards As GameLogic.AutoCardPlay = New GameLogic.AutoCardPlay(sk.trumpCard, Me)
-        Dim test As Object = New ListBox() {ListBox0, ListBox1, ListBox2, ListBox3}
+        Dim ListBoxes As Object = New ListBox() {ListBox0, ListBox1, ListBox2, ListBox3}
         Dim PlayersArr As HandCards() = {Hand0, Hand1, Hand2, Hand3}
         If CenterPanel.Children.Count = 4 Or Hand4.Cards.Count = 4 Then
             CenterPanel.Children.Clear()
@@ -1063,7 +1062,7 @@ Partial Public Class MainWindow
             If nextMove = 2 Then
                 If nextMove = 2 Then Exit Sub
             End If
-            If nextMove = j Then AutoCards.SelectCard(PlayersArr(nextMove), nextMove, sk.declarer, GameStatus, test(nextMove), sk.trumpCard, Nothing, Me, sk.leadSuit)
+            If nextMove = j Then AutoCards.SelectCard(PlayersArr(nextMove), nextMove, sk.declarer, GameStatus, ListBoxes(nextMove), sk.trumpCard, Nothing, Me, sk.leadSuit)
             If nextMove = j AndAlso j > 0 Then GameStatus = GameState.AnotherCardInTrick
 
         Next

@@ -8,11 +8,11 @@ Namespace Extensions
 Partial Module AllPlayers
 
     Public Function CaseFindFirstCardIsNothing(hc As HandCards, Wnd As MainWindow, CardsPanel As Object, TrumpID As Integer, LeadSuitID As Integer) As PlayingCard
-        ' LastOfSuit holds trump cards valued above 3, excluding the Ten, highest first. Only
+        ' HighTrumps holds trump cards valued above 3, excluding the Ten, highest first. Only
         ' whether it holds any card matters here.
-        Dim LastOfSuit = (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = TrumpID Where card.CardValue <> CardValue.Ten Where card.CardValue > CardValue.Over)
+        Dim HighTrumps = (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = TrumpID Where card.CardValue <> CardValue.Ten Where card.CardValue > CardValue.Over)
 
-        If LastOfSuit.FirstOrDefault IsNot Nothing Then
+        If HighTrumps.FirstOrDefault IsNot Nothing Then
             ' With such a trump in hand, lead the highest lead-suit card above 3 that is not a
             ' Ten. This gives Nothing when no lead-suit card qualifies.
             Return (From card In hc.Cards Order By card.CardValue Descending Where card.CardType = LeadSuitID Where card.CardValue <> CardValue.Ten Where card.CardValue > CardValue.Over).FirstOrDefault

@@ -23,12 +23,12 @@ Namespace Extensions
             If TrumpID = 4 Then 'Wenz
                 ' CardsPanel is late-bound, so it must expose Items with Count and Item(j), and
                 ' each item must cast to PlayingCard.
-                Dim MaxCount As Object = CardsPanel.Items
+                Dim PanelCards As Object = CardsPanel.Items
 
-                If MaxCount.Count > 0 Then
-                    For j = 0 To MaxCount.Count - 1
+                If PanelCards.Count > 0 Then
+                    For j = 0 To PanelCards.Count - 1
                         If sWinCard.Contains("U") Then 'U = Unter
-                            itm = MaxCount.Item(j)
+                            itm = PanelCards.Item(j)
                             If itm.CardShortName.Contains("U") AndAlso LeadSuitID = TrumpID Then
                                 tempCard = CType(itm, Models.PlayingCard)
                                 If tc.IsCardLower(tc.GetWinnerCard, tempCard) Then
@@ -38,7 +38,7 @@ Namespace Extensions
                                 tempCard = Nothing
                             End If
                         Else
-                            itm = MaxCount.Item(j)
+                            itm = PanelCards.Item(j)
                             If itm.CardType = LeadSuitID Then
                                 If itm.CardShortName.Contains("U") = False And AllPlayers.GetHighestCard(hc, LeadSuitID, TrumpID) IsNot Nothing Then
                                     If (itm.ToString = AllPlayers.GetHighestCard(hc, LeadSuitID, TrumpID).ToString) Then
@@ -50,7 +50,7 @@ Namespace Extensions
                     Next
                 End If
 
-                MaxCount = Nothing
+                PanelCards = Nothing
             End If
 
             ' If no card is found, tempCard stays Nothing, so callers must handle a Nothing
@@ -106,14 +106,14 @@ Namespace Extensions
         <Extension()>
         Public Function GetDonationCard(tc As Models.TrickContent, hand As Models.HandCards, TrumpCardID As Integer) As String
 
-            Dim sWinnerCard As String
+            Dim sNonTrumpCards As String
             Dim line As String
 
-            sWinnerCard = hand.GetHandExTrumpString(TrumpCardID)
+            sNonTrumpCards = hand.GetHandExTrumpString(TrumpCardID)
 
-            If sWinnerCard IsNot Nothing Then
+            If sNonTrumpCards IsNot Nothing Then
 
-                Dim lines() As String = sWinnerCard.Split(Environment.NewLine)
+                Dim lines() As String = sNonTrumpCards.Split(Environment.NewLine)
 
                 For Each theLine In lines
                     line = theLine
@@ -127,7 +127,7 @@ Namespace Extensions
                     End If
                 Next
 
-                lines = sWinnerCard.Split(Environment.NewLine)
+                lines = sNonTrumpCards.Split(Environment.NewLine)
 
                 For Each theLine In lines
                     line = theLine
@@ -139,7 +139,7 @@ Namespace Extensions
                     End If
                 Next
 
-                lines = sWinnerCard.Split(Environment.NewLine)
+                lines = sNonTrumpCards.Split(Environment.NewLine)
 
                 For Each theLine In lines
                     line = theLine
@@ -151,7 +151,7 @@ Namespace Extensions
                     End If
                 Next
 
-                lines = sWinnerCard.Split(Environment.NewLine)
+                lines = sNonTrumpCards.Split(Environment.NewLine)
 
                 For Each theLine In lines
                     line = theLine

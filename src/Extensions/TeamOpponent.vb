@@ -53,36 +53,36 @@ Namespace Extensions
             Dim itm As Object
             ' CardsPanel is late-bound, so it must expose Items with Count and Item(j), and each
             ' item must cast to PlayingCard.
-            Dim MaxCount As Object = CardsPanel.Items
-            If MaxCount.Count > 0 Then
-                For j = 0 To MaxCount.Count - 1
+            Dim PanelCards As Object = CardsPanel.Items
+            If PanelCards.Count > 0 Then
+                For j = 0 To PanelCards.Count - 1
                     If TrickState.CurrentTrickWinner = Wnd.iCoSpieler Or TrickState.CurrentTrickWinner = Wnd.sk.declarer Then
-                        If TrickState.IsCardLower(TrickState.GetWinnerCard, MaxCount.Item(j)) Then
+                        If TrickState.IsCardLower(TrickState.GetWinnerCard, PanelCards.Item(j)) Then
                             If tempCard Is Nothing Then
                                 ' LeadSuitID values 0 to 3 map to the four suit trackers. Any
                                 ' other value never sets the fallback, so only trumps can be
                                 ' chosen.
                                 If LeadSuitID = 0 Then    'Schellen
                                     If Wnd.ShellsColor.IsPlayedTwice = False Then
-                                        itm = MaxCount.Item(j)
+                                        itm = PanelCards.Item(j)
                                         tempCard = CType(itm, Models.PlayingCard)
                                     End If
                                 End If
                                 If LeadSuitID = 1 Then    ' Herz
                                     If Wnd.HeartsColor.IsPlayedTwice = False Then
-                                        itm = MaxCount.Item(j)
+                                        itm = PanelCards.Item(j)
                                         tempCard = CType(itm, Models.PlayingCard)
                                     End If
                                 End If
                                 If LeadSuitID = 2 Then    ' Grün
                                     If Wnd.SpadesColor.IsPlayedTwice = False Then
-                                        itm = MaxCount.Item(j)
+                                        itm = PanelCards.Item(j)
                                         tempCard = CType(itm, Models.PlayingCard)
                                     End If
                                 End If
                                 If LeadSuitID = 3 Then    ' Eichel
                                     If Wnd.AcornColor.IsPlayedTwice = False Then
-                                        itm = MaxCount.Item(j)
+                                        itm = PanelCards.Item(j)
                                         tempCard = CType(itm, Models.PlayingCard)
                                     End If
                                 End If
@@ -94,7 +94,7 @@ Namespace Extensions
                             ' This runs whether or not the fallback was just set, so any beating
                             ' trump overwrites it, and a later beating trump overwrites an earlier
                             ' one.
-                            itm = MaxCount.Item(j)
+                            itm = PanelCards.Item(j)
                             If itm.CardType = TrumpID Then
                                 tempCard = CType(itm, Models.PlayingCard)
                                 If tempCard IsNot Nothing Then
@@ -108,7 +108,7 @@ Namespace Extensions
                 Next
             End If
 
-            MaxCount = Nothing
+            PanelCards = Nothing
 
             Return tempCard
         End Function

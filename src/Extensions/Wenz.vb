@@ -13,7 +13,7 @@ Module Wenz
 
     Public Function PlayTogether_WenzUsage(hand As HandCards, PlayerID As Integer, DeclarerID As Integer, GameStatus As Object, sHandCards As Object, TrumpCardID As Integer, CardsPanel As Object, Wnd As MainWindow, LeadSuitID As Integer) As Boolean
 
-        Dim freiZwischenspieler As Integer
+        Dim TrickWinner As Integer
 
         ' Outside the Wenz contract the player always supports the trick.
         If TrumpCardID <> 4 Then Return True
@@ -52,16 +52,16 @@ Module Wenz
                     If Wnd.TrickState.IsCardLower(Wnd.TrickState.Cards(HighestCardPosition), Wnd.TrickState.Cards(i + 1)) Then HighestCardPosition = i + 1
                 Next
                 ' Maps the winning position 0-3 to the player who laid that card.
-                If HighestCardPosition = 0 Then freiZwischenspieler = Wnd.TrickState.PlayerIdCard1
-                If HighestCardPosition = 1 Then freiZwischenspieler = Wnd.TrickState.PlayerIdCard2
-                If HighestCardPosition = 2 Then freiZwischenspieler = Wnd.TrickState.PlayerIdCard3
-                If HighestCardPosition = 3 Then freiZwischenspieler = Wnd.TrickState.PlayerIdCard4
+                If HighestCardPosition = 0 Then TrickWinner = Wnd.TrickState.PlayerIdCard1
+                If HighestCardPosition = 1 Then TrickWinner = Wnd.TrickState.PlayerIdCard2
+                If HighestCardPosition = 2 Then TrickWinner = Wnd.TrickState.PlayerIdCard3
+                If HighestCardPosition = 3 Then TrickWinner = Wnd.TrickState.PlayerIdCard4
 
                 ' The declarer already holds the trick, so support it.
-                If freiZwischenspieler = DeclarerID Then Return True
+                If TrickWinner = DeclarerID Then Return True
 
-                If freiZwischenspieler <> DeclarerID Then
-                    If freiZwischenspieler <> Wnd.iCoSpieler Then
+                If TrickWinner <> DeclarerID Then
+                    If TrickWinner <> Wnd.iCoSpieler Then
                         ' Turns the reference card into the under of the lead suit, which the
                         ' winning card is measured against.
                         _wantedLeadSuit.CardValue = CardValue.Under
@@ -69,7 +69,7 @@ Module Wenz
                         If PlayerID <> DeclarerID Then
                             '--> der 1.Mitspieler
                             If Wnd.TrickState.IsCardLower(Wnd.TrickState.Cards(HighestCardPosition), _wantedLeadSuit) Then Return True
-                            If freiZwischenspieler = DeclarerID Then Return True
+                            If TrickWinner = DeclarerID Then Return True
                         Else
                             '--> der Alleinspieler
                             If PlayerID = DeclarerID Then
@@ -87,12 +87,12 @@ Module Wenz
             For i = 0 To Wnd.TrickState.CountCardsInTrick - 2
                 If Wnd.TrickState.IsCardLower(Wnd.TrickState.Cards(HighestCardPosition), Wnd.TrickState.Cards(i + 1)) Then HighestCardPosition = i + 1
             Next
-            If HighestCardPosition = 0 Then freiZwischenspieler = Wnd.TrickState.PlayerIdCard1
-            If HighestCardPosition = 1 Then freiZwischenspieler = Wnd.TrickState.PlayerIdCard2
-            If HighestCardPosition = 2 Then freiZwischenspieler = Wnd.TrickState.PlayerIdCard3
-            If HighestCardPosition = 3 Then freiZwischenspieler = Wnd.TrickState.PlayerIdCard4
+            If HighestCardPosition = 0 Then TrickWinner = Wnd.TrickState.PlayerIdCard1
+            If HighestCardPosition = 1 Then TrickWinner = Wnd.TrickState.PlayerIdCard2
+            If HighestCardPosition = 2 Then TrickWinner = Wnd.TrickState.PlayerIdCard3
+            If HighestCardPosition = 3 Then TrickWinner = Wnd.TrickState.PlayerIdCard4
 
-            If freiZwischenspieler <> DeclarerID AndAlso PlayerID = DeclarerID Then Return True
+            If TrickWinner <> DeclarerID AndAlso PlayerID = DeclarerID Then Return True
 
         End If
 

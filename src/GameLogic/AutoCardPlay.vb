@@ -233,9 +233,9 @@ Namespace GameLogic
             If GameStatus.ToString = "SpielAus" Then Wnd.GameOver = True
             If GameStatus.ToString = "SpielAus" Then Return BestCard
 
-            Dim FirstCardCurrentTrick = CardsPanel.Items
+            Dim PanelCards = CardsPanel.Items
 
-            If FirstCardCurrentTrick.Count > 0 Then
+            If PanelCards.Count > 0 Then
                 If hc.HandIsInTeamDeclarer Then
                     ' For the declarer holding an ace in tricks 6 to 8, the Ace is chosen
                     ' only if it is of the lead suit.
@@ -263,7 +263,7 @@ Namespace GameLogic
                 End If
             End If
 
-            If FirstCardCurrentTrick.Count > 0 Then
+            If PanelCards.Count > 0 Then
                 If hc.HandIsInTeamDeclarer Then
                     ' The team-declarer trump check overrides the choice above and returns at
                     ' once, ahead of the opponent and fallback checks.
@@ -287,7 +287,7 @@ Namespace GameLogic
                 End If
             End If
 
-            FirstCardCurrentTrick = Nothing
+            PanelCards = Nothing
 
             If AllPlayers.CaseFindFirstCardIsNothing(hc, Wnd, CardsPanel, TrumpID, LeadSuitID) IsNot Nothing Then
                 BestCard = AllPlayers.CaseFindFirstCardIsNothing(hc, Wnd, CardsPanel, TrumpID, LeadSuitID)
@@ -318,8 +318,8 @@ Namespace GameLogic
                 If GameStatus.ToString = "SpielAus" Then Wnd.GameOver = True
                 If GameStatus.ToString = "SpielAus" Then Exit Function
 
-                Dim SchmearCard As PlayingCard, FirstCardCurrentTrick As Object
-                FirstCardCurrentTrick = CardsPanel.Items
+                Dim SchmearCard As PlayingCard, PanelCards As Object
+                PanelCards = CardsPanel.Items
 
                 ' sHandCards muss 7 8 9 Trump enthalten
                 If sHandCards Is Nothing Then
@@ -467,12 +467,12 @@ Namespace GameLogic
                 ' The helper's card is matched against the panel by ToString text, and the panel's
                 ' own item is returned. The loop keeps the last match.
                 If TrumpID = 4 And SchmearCard Is Nothing Then
-                    If FirstCardCurrentTrick.Count > 0 Then
-                        For iFLL = 0 To FirstCardCurrentTrick.Count - 1
-                            If FirstCardCurrentTrick.Item(iFLL).CardType = LeadSuitID Then
-                                If FirstCardCurrentTrick.Item(iFLL).CardShortName.Contains("U") = False And AllPlayers.GetLowestCard(hc, LeadSuitID, TrumpID) IsNot Nothing Then
-                                    If FirstCardCurrentTrick.Item(iFLL).ToString = AllPlayers.GetLowestCard(hc, LeadSuitID, TrumpID).ToString Then
-                                        SchmearCard = FirstCardCurrentTrick.Item(iFLL)
+                    If PanelCards.Count > 0 Then
+                        For i = 0 To PanelCards.Count - 1
+                            If PanelCards.Item(i).CardType = LeadSuitID Then
+                                If PanelCards.Item(i).CardShortName.Contains("U") = False And AllPlayers.GetLowestCard(hc, LeadSuitID, TrumpID) IsNot Nothing Then
+                                    If PanelCards.Item(i).ToString = AllPlayers.GetLowestCard(hc, LeadSuitID, TrumpID).ToString Then
+                                        SchmearCard = PanelCards.Item(i)
                                     End If
                                 End If
                             End If
@@ -483,11 +483,11 @@ Namespace GameLogic
                 ' In the TrumpID 4 branch, when our ace holds the trick, the throw-away card from
                 ' the panel is added.
                 If TrumpID = 4 And SchmearCard Is Nothing And hc.TrickIsOur And tc.GetWinnerCard.CardValue = CardValue.Ace Then
-                    If FirstCardCurrentTrick.Count > 0 Then
-                        For iFLL = 0 To FirstCardCurrentTrick.Count - 1
-                            If FirstCardCurrentTrick.Item(iFLL).CardShortName.Contains("U") = False And FindThrowAwayCard(CardsPanel, TrumpID, Wnd, LeadSuitID) IsNot Nothing Then
-                                If FirstCardCurrentTrick.Item(iFLL).ToString = FindThrowAwayCard(CardsPanel, TrumpID, Wnd, LeadSuitID).ToString Then
-                                    SchmearCard = FirstCardCurrentTrick.Item(iFLL)
+                    If PanelCards.Count > 0 Then
+                        For i = 0 To PanelCards.Count - 1
+                            If PanelCards.Item(i).CardShortName.Contains("U") = False And FindThrowAwayCard(CardsPanel, TrumpID, Wnd, LeadSuitID) IsNot Nothing Then
+                                If PanelCards.Item(i).ToString = FindThrowAwayCard(CardsPanel, TrumpID, Wnd, LeadSuitID).ToString Then
+                                    SchmearCard = PanelCards.Item(i)
                                 End If
                             End If
                         Next
@@ -497,11 +497,11 @@ Namespace GameLogic
                 ' When an opponent holds the trick, any U that beats the winner is taken; with
                 ' several, the last one in the panel wins.
                 If TrumpID = 4 And SchmearCard Is Nothing And hc.TrickIsOur = False Then
-                    If FirstCardCurrentTrick.Count > 0 Then
-                        For iFLL = 0 To FirstCardCurrentTrick.Count - 1
-                            If FirstCardCurrentTrick.Item(iFLL).CardShortName.Contains("U") Then
-                                If tc.IsCardLower(tc.GetWinnerCard, FirstCardCurrentTrick.Item(iFLL)) Then
-                                    SchmearCard = FirstCardCurrentTrick.Item(iFLL)
+                    If PanelCards.Count > 0 Then
+                        For i = 0 To PanelCards.Count - 1
+                            If PanelCards.Item(i).CardShortName.Contains("U") Then
+                                If tc.IsCardLower(tc.GetWinnerCard, PanelCards.Item(i)) Then
+                                    SchmearCard = PanelCards.Item(i)
                                 End If
                             End If
                         Next
@@ -675,10 +675,10 @@ Namespace GameLogic
                 ' In the TrumpID 4 branch this loop overrides any card chosen above. When the
                 ' trick text matches, the last U in the panel is returned.
                 If Wnd.sFirstCardCurrentTrick.Contains("U") Or Wnd.sFirstCardCurrentTrick.Contains("♠♠") Then
-                    If FirstCardCurrentTrick.Count > 0 And TrumpID = 4 Then
-                        For iFLL = 0 To FirstCardCurrentTrick.Count - 1
-                            If FirstCardCurrentTrick.Item(iFLL).CardShortName.Contains("U") Then
-                                SchmearCard = FirstCardCurrentTrick.Item(iFLL)
+                    If PanelCards.Count > 0 And TrumpID = 4 Then
+                        For i = 0 To PanelCards.Count - 1
+                            If PanelCards.Item(i).CardShortName.Contains("U") Then
+                                SchmearCard = PanelCards.Item(i)
                             End If
                         Next
                     End If
@@ -686,7 +686,7 @@ Namespace GameLogic
 
                 ' This is the final fallback. Before trick 7 a called ace returned here is refused
                 ' and replaced by a throw-away card that is not an ace.
-                If FirstCardCurrentTrick.Count > 0 AndAlso SchmearCard Is Nothing Then
+                If PanelCards.Count > 0 AndAlso SchmearCard Is Nothing Then
                     If AllPlayers.CaseFindCardIsNothing(hc, Wnd, CardsPanel, TrumpID, LeadSuitID) IsNot Nothing Then
                         SchmearCard = AllPlayers.CaseFindCardIsNothing(hc, Wnd, CardsPanel, TrumpID, LeadSuitID)
                     End If
@@ -702,7 +702,7 @@ Namespace GameLogic
                     End If
                 End If
 
-                FirstCardCurrentTrick = Nothing
+                PanelCards = Nothing
                 Return SchmearCard
 
             Catch ex As Exception
@@ -775,21 +775,21 @@ Namespace GameLogic
         Public Function FindThrowAwayCard(CardsPanel As Object, TrumpID As Integer, Wnd As MainWindow, LeadSuitID As Integer) As PlayingCard
             Dim ShortCard As PlayingCard
 
-            Dim FirstCardCurrentTrick = CardsPanel.Items
-            If FirstCardCurrentTrick.Count > 0 Then
-                For iFLL = 0 To FirstCardCurrentTrick.Count - 1
-                    If FirstCardCurrentTrick.Item(iFLL).CardShortName.Contains("O") = False AndAlso FirstCardCurrentTrick.Item(iFLL).CardShortName.Contains("U") = False Then
+            Dim PanelCards = CardsPanel.Items
+            If PanelCards.Count > 0 Then
+                For i = 0 To PanelCards.Count - 1
+                    If PanelCards.Item(i).CardShortName.Contains("O") = False AndAlso PanelCards.Item(i).CardShortName.Contains("U") = False Then
                         If Wnd.TrickState.CountCardsInTrick > 0 Then
-                            If FirstCardCurrentTrick.Item(iFLL).CardType <> LeadSuitID AndAlso
-                                FirstCardCurrentTrick.Item(iFLL).CardType <> TrumpID AndAlso
-                                FirstCardCurrentTrick.Item(iFLL).CardType <> Wnd.RufAs.CardType AndAlso
+                            If PanelCards.Item(i).CardType <> LeadSuitID AndAlso
+                                PanelCards.Item(i).CardType <> TrumpID AndAlso
+                                PanelCards.Item(i).CardType <> Wnd.RufAs.CardType AndAlso
                                 LeadSuitID <> TrumpID Then
-                                If FirstCardCurrentTrick.Item(iFLL).CardShortName.Contains("7") Or
-                                    FirstCardCurrentTrick.Item(iFLL).CardShortName.Contains("8") Or
-                                FirstCardCurrentTrick.Item(iFLL).CardShortName.Contains("9") Or
-                                FirstCardCurrentTrick.Item(iFLL).CardShortName.Contains("K") Or
-                                FirstCardCurrentTrick.Item(iFLL).CardShortName.Contains("10") Then
-                                    ShortCard = FirstCardCurrentTrick.Item(iFLL)
+                                If PanelCards.Item(i).CardShortName.Contains("7") Or
+                                    PanelCards.Item(i).CardShortName.Contains("8") Or
+                                PanelCards.Item(i).CardShortName.Contains("9") Or
+                                PanelCards.Item(i).CardShortName.Contains("K") Or
+                                PanelCards.Item(i).CardShortName.Contains("10") Then
+                                    ShortCard = PanelCards.Item(i)
                                 End If
                             End If
                         End If
@@ -797,7 +797,7 @@ Namespace GameLogic
                 Next
             End If
 
-            FirstCardCurrentTrick = Nothing
+            PanelCards = Nothing
             Return ShortCard
         End Function
 
@@ -808,21 +808,21 @@ Namespace GameLogic
         ''' </summary>
         Public Function ThrowAwayCardExCallAce(CardsPanel As Object, TrumpID As Integer, Wnd As MainWindow, LeadSuitID As Integer) As PlayingCard
             Dim ShortCard As PlayingCard
-            Dim FirstCardLastTrick = CardsPanel.Items
-            If FirstCardLastTrick.Count > 0 Then
-                For i = 0 To FirstCardLastTrick.Count - 1
-                    If FirstCardLastTrick.Item(i).CardShortName.Contains("O") = False And FirstCardLastTrick.Item(i).CardShortName.Contains("U") = False Then
+            Dim PanelCards = CardsPanel.Items
+            If PanelCards.Count > 0 Then
+                For i = 0 To PanelCards.Count - 1
+                    If PanelCards.Item(i).CardShortName.Contains("O") = False And PanelCards.Item(i).CardShortName.Contains("U") = False Then
                         If Wnd.TrickState.CountCardsInTrick > 0 Then
-                            If FirstCardLastTrick.Item(i).CardType <> LeadSuitID And FirstCardLastTrick.Item(i).CardType <> TrumpID Then
-                                If FirstCardLastTrick.Item(i).CardValue <> Wnd.RufAs.CardValue Then
-                                    If FirstCardLastTrick.Item(i) IsNot Nothing Then
-                                        ShortCard = CType(FirstCardLastTrick.Item(i), PlayingCard)
+                            If PanelCards.Item(i).CardType <> LeadSuitID And PanelCards.Item(i).CardType <> TrumpID Then
+                                If PanelCards.Item(i).CardValue <> Wnd.RufAs.CardValue Then
+                                    If PanelCards.Item(i) IsNot Nothing Then
+                                        ShortCard = CType(PanelCards.Item(i), PlayingCard)
                                     End If
                                     ' This assigns the same card as just above, so the suit test
                                     ' does not change the result.
-                                    If FirstCardLastTrick.Item(i).CardType <> Wnd.RufAs.CardType Then
-                                        If FirstCardLastTrick.Item(i) IsNot Nothing Then
-                                            ShortCard = CType(FirstCardLastTrick.Item(i), PlayingCard)
+                                    If PanelCards.Item(i).CardType <> Wnd.RufAs.CardType Then
+                                        If PanelCards.Item(i) IsNot Nothing Then
+                                            ShortCard = CType(PanelCards.Item(i), PlayingCard)
                                         End If
                                     End If
                                 End If
@@ -832,7 +832,7 @@ Namespace GameLogic
                 Next
             End If
 
-            FirstCardLastTrick = Nothing
+            PanelCards = Nothing
             If ShortCard IsNot Nothing Then Debug.Print("ACP 824 ThrowAwayCardExCallAce, " & ShortCard.CardShortName & ShortCard.CardSymbol)
             Return ShortCard
 

@@ -20,7 +20,7 @@ Namespace Models
         Implements IDisposable
 
         Private nameValue As String
-        Private IdValue As Int32
+        Private trumpIdValue As Int32
 
         ''' <summary>
         ''' PlayerID goes through SetValue, so PropertyChanged("PlayerID") is raised unless the
@@ -70,15 +70,15 @@ Namespace Models
         End Property
 
         ''' <summary>
-        ''' Backed by IdValue. Like Name and PlayerID, it raises PropertyChanged only when the value
+        ''' Backed by trumpIdValue. Like Name and PlayerID, it raises PropertyChanged only when the value
         ''' differs.
         ''' </summary>
         Public Property TrumpID As Integer
             Get
-                Return Me.IdValue
+                Return Me.trumpIdValue
             End Get
             Set(ByVal value As Integer)
-                SetValue(Me.IdValue, value, "TrumpID")
+                SetValue(Me.trumpIdValue, value, "TrumpID")
             End Set
         End Property
 
@@ -149,7 +149,7 @@ Namespace Models
             Return c1
         End Function
         Public Function GetHandHigherMediumTrumpCard(TrumpCardID As Integer, WinnerCard As PlayingCard, wnd As MainWindow) As PlayingCard
-            Dim Umlaut As PlayingCard = Nothing
+            Dim UnderCard As PlayingCard = Nothing
             Dim Medium As PlayingCard = Nothing
 
             Dim HandTrumps As List(Of PlayingCard) = GetHandTrumpCards(TrumpCardID)
@@ -170,10 +170,10 @@ Namespace Models
             For Each c As PlayingCard In HandTrumps
                 If wnd.TrickState.IsCardLower(WinnerCard, c) And c.CardValue = CardValue.Under Then
                     If c.CardValue = CardValue.Under Then
-                        Umlaut = c
+                        UnderCard = c
                         Return c
                     Else
-                        Umlaut = c
+                        UnderCard = c
                     End If
                 End If
             Next
