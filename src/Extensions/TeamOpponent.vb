@@ -11,7 +11,6 @@ Namespace Extensions
         ''' the called ace. CardsPanel and LeadSuitID are not read.
         ''' </summary>
         Public Function SelectFirstCardCallAceCheck_TO(hc As Models.HandCards, Wnd As MainWindow, CardsPanel As Object, TrumpID As Integer, LeadSuitID As Integer) As Models.PlayingCard
-            ' TO 1 Layer 10, 11 and 14
             Dim selectedCard As Models.PlayingCard
 
             If SearchCalledAce(hc, Wnd) IsNot Nothing Then
@@ -46,7 +45,6 @@ Namespace Extensions
         ''' lead-suit card followed by a beating trump of value 2 ends with the trump as the pick.
         ''' </summary>
         Public Function SelectNextCardTrumpCheck_TO(hc As Models.HandCards, Wnd As MainWindow, CardsPanel As Object, TrumpID As Integer, LeadSuitID As Integer) As Models.PlayingCard
-            ' Layer 2
             Dim j
             Dim tempCard As Models.PlayingCard
             Dim TrickState As Models.TrickContent = Wnd.TrickState
